@@ -1,0 +1,56 @@
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents StatusStrip1 As System.Windows.Forms.StatusStrip
+    Friend WithEvents ToolStripStatusLabel1 As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents lblStatus As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents timFinished As System.Windows.Forms.Timer
+    Friend WithEvents lblDecodeTime As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents ImageList1 As System.Windows.Forms.ImageList
+    Friend WithEvents tabControl1 As System.Windows.Forms.TabControl
+    Friend WithEvents TabRack1 As System.Windows.Forms.TabPage
+    Friend WithEvents dgRack1 As System.Windows.Forms.DataGridView
+    Friend WithEvents ToolStrip1 As System.Windows.Forms.ToolStrip
+    Friend WithEvents btnScan As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents btnFullScreenDecoding As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents btnShutDown As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ImageListBar As System.Windows.Forms.ImageList
+    Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
+    Friend WithEvents SystemToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExportToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuExportCSV As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSystemScan As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuSystemShutdown As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RackIDToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuRackIDDate As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuExportXL As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuExportCOM As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuExportXML As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSystemDecodeNormal As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSystemDecodeIntensive As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSystemMax As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SplitMain As System.Windows.Forms.SplitContainer
+    Friend WithEvents SplitContainer3 As System.Windows.Forms.SplitContainer
+    Friend WithEvents SplitContainer4 As System.Windows.Forms.SplitContainer
+    Friend WithEvents HelpToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuAbout As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents timLinear As System.Windows.Forms.Timer
+    Friend WithEvents TCPIPToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuTCPIPConfig As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuTCPIPEnable As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents timTCP As System.Windows.Forms.Timer
+    Friend WithEvents ToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PrintDocument1 As System.Drawing.Printing.PrintDocument
+    Friend WithEvents Acquisition1 As Atalasoft.Twain.Acquisition
+    Friend WithEvents mnuRackIDBefore As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuConfig As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuChooseDevice As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSetScanArea As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSearch As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tabImageControl As System.Windows.Forms.TabPage
+    Friend WithEvents pgImageControl As System.Windows.Forms.PropertyGrid
+End Class

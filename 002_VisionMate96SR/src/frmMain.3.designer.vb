@@ -1,0 +1,65 @@
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents tabCSV As System.Windows.Forms.TabPage
+    Friend WithEvents pgCSV As System.Windows.Forms.PropertyGrid
+    Friend WithEvents tabVP As System.Windows.Forms.TabPage
+    Friend WithEvents pgVP As System.Windows.Forms.PropertyGrid
+    Friend WithEvents tabXML As System.Windows.Forms.TabPage
+    Friend WithEvents tabXL As System.Windows.Forms.TabPage
+    Friend WithEvents tabCOM As System.Windows.Forms.TabPage
+    Friend WithEvents tabTCPServer As System.Windows.Forms.TabPage
+    Friend WithEvents tabTCPLog As System.Windows.Forms.TabPage
+    Friend WithEvents pgXML As System.Windows.Forms.PropertyGrid
+    Friend WithEvents pgXL As System.Windows.Forms.PropertyGrid
+    Friend WithEvents pgCOM As System.Windows.Forms.PropertyGrid
+    Friend WithEvents pgTCPIP As System.Windows.Forms.PropertyGrid
+    Friend WithEvents SplitContainer11 As System.Windows.Forms.SplitContainer
+    Friend WithEvents txtTCPLog As System.Windows.Forms.TextBox
+    Friend WithEvents Label13 As System.Windows.Forms.Label
+    Friend WithEvents lblIPAddress As System.Windows.Forms.Label
+    Friend WithEvents Label14 As System.Windows.Forms.Label
+    Friend WithEvents lblIPPort As System.Windows.Forms.Label
+    Friend WithEvents mnuEnableActiveX As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents timRemotingServer As System.Windows.Forms.Timer
+    Friend WithEvents tabActiveX As System.Windows.Forms.TabPage
+    Friend WithEvents lstActiveX As System.Windows.Forms.ListBox
+    Friend WithEvents btnDecodeType As System.Windows.Forms.ToolStripButton
+    Friend WithEvents lblDecodeType As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents ImageProToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SplitContainer1 As System.Windows.Forms.SplitContainer
+    Friend WithEvents dgResults1 As System.Windows.Forms.DataGridView
+    Friend WithEvents colName1 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents colData1 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents lblExpdTubes As System.Windows.Forms.Label
+    Friend WithEvents numExpected1 As System.Windows.Forms.NumericUpDown
+    Friend WithEvents numRows1 As System.Windows.Forms.NumericUpDown
+    Friend WithEvents cboRackSize1 As System.Windows.Forms.ComboBox
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents numCols1 As System.Windows.Forms.NumericUpDown
+    Friend WithEvents mvSmart1 As AxMVSmartControl.AxMVSmartControl
+    Friend WithEvents SplitContainer9 As System.Windows.Forms.SplitContainer
+    Friend WithEvents SplitContainer10 As System.Windows.Forms.SplitContainer
+    Friend WithEvents lblRackID1 As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents ToolStripLabel1 As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents timWobble As System.Windows.Forms.Timer
+    Friend WithEvents mnuRackIDAfter As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuRackIDTCPIP As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuRackIDFixed As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents txtRackIDFixed As System.Windows.Forms.ToolStripTextBox
+    Friend WithEvents mnuExportVMCSV As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tabVMXML As System.Windows.Forms.TabPage
+    Friend WithEvents pgVMCSV As System.Windows.Forms.PropertyGrid
+    Friend WithEvents mnuExportODBC As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tabODBC As System.Windows.Forms.TabPage
+    Friend WithEvents pgODBC As System.Windows.Forms.PropertyGrid
+    Friend WithEvents mnuNoReadText As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents txtNoRead As System.Windows.Forms.ToolStripTextBox
+    Friend WithEvents NoTubeTextToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents txtNoTube As System.Windows.Forms.ToolStripTextBox
+    Friend WithEvents mnuStartMinimized As System.Windows.Forms.ToolStripMenuItem
+
+End Class
