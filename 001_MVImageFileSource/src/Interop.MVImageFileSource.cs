@@ -105,6 +105,21 @@ namespace MVImageFileSource
         extern void IMVImageFileSource3.PutBitmapVB([In] ref Array byData, [In] int Width, [In] int Height, [In] int BitsPerPixel);
         [MethodImpl(MethodImplOptions.InternalCall)]
         extern void IMVImageFileSource3.GetBitmapVB(out Array byData, out int pWidth, out int pHeight, out int pBitsPerPixel);
+        public virtual extern event IMVFilterEvents_MVFilterMessageEventHandler MVFilterMessage;
+    }
+
+    [Guid("4AB392F4-6DF0-4358-9DAF-A6EEC444EEEB")]
+    [CoClass(typeof(CMVImageFileSourceClass))]
+    [ComImport]
+    public interface CMVImageFileSource : IMVImageFileSource3, IMVFilterEvents_Event
+    {
+    }
+
+    [ComVisible(false)]
+    [TypeLibType(TypeLibTypeFlags.FHidden)]
+    public interface IMVFilterEvents_Event
+    {
+        event IMVFilterEvents_MVFilterMessageEventHandler MVFilterMessage;
     }
 
     [TypeLibType(TypeLibTypeFlags.FOleAutomation)]

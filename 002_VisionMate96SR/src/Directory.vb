@@ -159,4 +159,12 @@ Public Class cRackSettings
             iR1Height = value
         End Set
     End Property
+    <System.ComponentModel.Browsable(False)> Public Property ScannerName() As String
+        Get
+            Return sScannerName
+        End Get
+        Set(ByVal value As String)
+            sScannerName = value
+        End Set
+    End Property
 End Class

@@ -5,7 +5,7 @@ Imports System.Threading
 ''' Bridges a TCPSession to the rest of the program. Each session event is raised again under the
 ''' same name, and replies are built from oTCPSettings. Status requests are answered here directly.
 ''' </summary>
-Public Class cTCPServer
+Partial Public Class cTCPServer
     Inherits System.ComponentModel.StringConverter
     Private serverSocket As Socket
     Private sTempPrefix As String

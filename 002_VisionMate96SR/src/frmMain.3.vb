@@ -88,7 +88,7 @@ Partial Public Class frmMain
             ' and UserLoggedIn skips the empty slot.
             If blLogout = True Then ReDim aTabs(0)
             tabControl1.SuspendLayout()
-            For Each oThisTab As TabPage In tabControl1.TabPages
+            For Each oThisTab As TabPage In tabControl1.TabPages.Cast(Of TabPage).ToArray()
                 ' TabRack1 and tabResults stay visible for every user level. Every other tab is
                 ' removed.
                 If oThisTab.Name <> "TabRack1" AndAlso oThisTab.Name <> "tabResults" Then

@@ -388,7 +388,6 @@ Partial Public Class frmMain
 
 #Region " Search for Tubes "
 
-    Private WithEvents fClose As frmClose, fSetScanArea As frmSetScanArea
 #End Region
 
 End Class

@@ -10,7 +10,6 @@ Imports VisionMate96_SR.modTypeLibs
 Imports VisionMate96_SR.modConstants
 Imports System.Drawing.Image
 Imports System.Drawing
-Imports Interop.SteribarDecoder  'Included for Steribar Decoder
 Imports System.Runtime.Serialization.Formatters
 Imports System.Drawing.Printing
 Imports System.Drawing.Drawing2D

@@ -20,7 +20,7 @@ Partial Public Class frmSetScanArea
     Private ActiveAdornment As Integer
     Private MousePos As Point
     Private BackBrush As SolidBrush
-    Private LinePen() As Pen
+    Private LinePen(1) As Pen
 
     Public Sub New()
         InitializeComponent()
@@ -28,7 +28,7 @@ Partial Public Class frmSetScanArea
         AddHandler picFullScan.MouseDown, AddressOf picFullScan_MouseDown
     End Sub
 
-    Private Sub frmSetScanArea_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub frmSetScanArea_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Me.Text = "Set Rack ROI for Rack Type: [" & sRackType & "]"
             If picFullScan.Image IsNot Nothing Then
