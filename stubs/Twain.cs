@@ -8,7 +8,6 @@ using System.Collections;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
-using System.Threading;
 
 namespace Atalasoft.Twain
 {
@@ -92,7 +91,7 @@ namespace Atalasoft.Twain
             string file = BedFile;
             if (string.IsNullOrEmpty(file) || !System.IO.File.Exists(file))
                 throw new InvalidOperationException("The scanner bed image (VM_SCANNER_BED) was not found.");
-            using (var img = Image.FromFile(file)) return new Bitmap(img) { Tag = img.HorizontalResolution };
+            using (var img = Image.FromFile(file)) return new Bitmap(img) { Tag = (float)Math.Round(img.HorizontalResolution) };
         }
 
         static SizeF BedInches()
@@ -124,9 +123,12 @@ namespace Atalasoft.Twain
                 using (var g = Graphics.FromImage(image))
                     g.DrawImage(bed, new Rectangle(0, 0, crop.Width, crop.Height), crop, GraphicsUnit.Pixel);
             }
-            SendOrPostCallback deliver = _ => { State = DeviceState.Unacquired; owner.OnImageAcquired(new AcquireEventArgs(image)); };
-            var context = SynchronizationContext.Current;
-            if (ModalAcquire || context == null) deliver(null); else context.Post(deliver, null);
+            Action deliver = () => { State = DeviceState.Unacquired; owner.OnImageAcquired(new AcquireEventArgs(image)); };
+            if (ModalAcquire) { deliver(); return; }
+            // Delivered later by the calling thread's message loop, as a modeless acquire is.
+            var later = new System.Windows.Forms.Timer { Interval = 1 };
+            later.Tick += (sender, e) => { later.Dispose(); deliver(); };
+            later.Start();
         }
     }
 

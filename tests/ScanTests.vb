@@ -1,0 +1,51 @@
+Public Class ScanTests
+
+    Private Shared ReadOnly Rack96Area As New RectangleF(0.87, 1.29, 2.84, 4.25)
+
+    ''' <summary>A 12 x 8 rack with codes, three empty positions and one damaged code.</summary>
+    Private Shared Function Rack96() As String(,)
+        Dim aCodes(11, 7) As String
+        For c As Integer = 0 To 11
+            For r As Integer = 0 To 7
+                aCodes(c, r) = "TB" & (c * 8 + r).ToString("0000")
+            Next
+        Next
+        aCodes(0, 0) = Nothing
+        aCodes(5, 3) = Nothing
+        aCodes(11, 7) = Nothing
+        aCodes(7, 2) = "!TB0058"
+        Return aCodes
+    End Function
+
+    <Fact>
+    Public Sub ScanButtonDecodesTheRackIntoGridTableAndCounts()
+        Using oHost As New ProgramHost
+            Dim oMain As frmMain = oHost.StartAsAdmin()
+            ProgramHost.BeginBehindHardwareCheck(oMain, MakeBed(Rack96(), Rack96Area))
+            oMain.Invoke(Sub()
+                             oMain.cboRackSize1.SelectedIndex = 0
+                             oMain.btnScan.PerformClick()
+                         End Sub)
+            ProgramHost.WaitUntil(oMain, Function() oMain.dgResults1.Rows(0).Cells("colData1").Value IsNot Nothing AndAlso oMain.dgResults1.Rows(0).Cells("colData1").Value.ToString <> "", 60000)
+            oMain.Invoke(Sub()
+                             Dim dg As DataGridView = oMain.dgRack1
+                             Assert.Equal(12, dg.ColumnCount)
+                             Assert.Equal(8, dg.RowCount)
+                             Assert.Equal("TB0001", dg.Rows(1).Cells(0).Value)
+                             Assert.Equal("TB0094", dg.Rows(6).Cells(11).Value)
+                             Assert.Equal("No Tube", dg.Rows(0).Cells(0).Value)
+                             Assert.Equal(Color.Red, dg.Rows(0).Cells(0).Style.BackColor)
+                             Assert.Equal("No Read", dg.Rows(2).Cells(7).Value)
+                             Assert.Equal(Color.Orange, dg.Rows(2).Cells(7).Style.BackColor)
+                             Assert.Equal("No Tube", dg.Rows(3).Cells(5).Value)
+                             Assert.Equal("92", oMain.dgResults1.Rows(0).Cells("colData1").Value.ToString)
+                             Assert.Equal("1", oMain.dgResults1.Rows(1).Cells("colData1").Value.ToString)
+                             Assert.Equal("3", oMain.dgResults1.Rows(2).Cells("colData1").Value.ToString)
+                             Assert.Contains("A" & vbTab & "02" & vbTab & "TB0008", oMain.txtResults1.Text)
+                             Assert.StartsWith("Scan:", oMain.lblDecodeTime.Text)
+                             Assert.Equal(oMain.lblRackID1.Text, oMain.TabRack1.Text)
+                         End Sub)
+        End Using
+    End Sub
+
+End Class
