@@ -85,14 +85,26 @@ Public NotInheritable Class ProgramHost
         Loop
     End Sub
 
+    ''' <summary>Logs in through the login dialog; returns the dialog when it stays open.</summary>
+    Public Function LogIn(ByVal sUser As String, ByVal sPassword As String) As frmLogin
+        Dim oLogin As frmLogin = WaitForm(Of frmLogin)()
+        Dim iMessages As Integer = Messages.Count
+        oLogin.BeginInvoke(Sub()
+                               oLogin.txtUserName.Text = sUser
+                               oLogin.txtPassword.Text = sPassword
+                               oLogin.btnOK.PerformClick()
+                           End Sub)
+        Dim dtEnd As Date = Now.AddSeconds(30)
+        Do While oLogin.Visible AndAlso Messages.Count = iMessages AndAlso Now < dtEnd
+            Thread.Sleep(100)
+        Loop
+        Thread.Sleep(300)
+        Return If(oLogin.Visible, oLogin, Nothing)
+    End Function
+
     ''' <summary>Starts the program and logs in as the default administrator.</summary>
     Public Function StartAsAdmin() As frmMain
-        Dim oLogin As frmLogin = WaitForm(Of frmLogin)()
-        oLogin.Invoke(Sub()
-                          oLogin.txtUserName.Text = "Admin"
-                          oLogin.txtPassword.Text = "Brimerel"
-                          oLogin.btnOK.PerformClick()
-                      End Sub)
+        LogIn("Admin", "Brimerel")
         Dim oMain As frmMain = WaitForm(Of frmMain)()
         WaitUntil(oMain, Function() oMain.lblUser.Text <> String.Empty)
         Return oMain
