@@ -48,4 +48,41 @@ Public Class ScanTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub RackIDAskedBeforeOrFixedNamesTheScanOfA24Rack()
+        Dim aCodes(5, 3) As String
+        For c As Integer = 0 To 5
+            For r As Integer = 0 To 3
+                aCodes(c, r) = "S24-" & c & r
+            Next
+        Next
+        Using oHost As New ProgramHost
+            Dim oMain As frmMain = oHost.StartAsAdmin()
+            ProgramHost.BeginBehindHardwareCheck(oMain, MakeBed(aCodes, Rack96Area))
+            oMain.Invoke(Sub()
+                             oMain.cboRackSize1.SelectedIndex = 2
+                             oMain.mnuRackIDBefore.PerformClick()
+                         End Sub)
+            oMain.BeginInvoke(Sub() oMain.btnScan.PerformClick())
+            Dim oAsk As frmRackID = oHost.WaitForm(Of frmRackID)()
+            oAsk.Invoke(Sub()
+                            Assert.Equal("Brimerel Rack", oAsk.txtRack1.Text)
+                            oAsk.txtRack1.Text = "PLATE-7"
+                            oAsk.btnOK.PerformClick()
+                        End Sub)
+            ProgramHost.WaitUntil(oMain, Function() CStr(oMain.dgResults1.Rows(0).Cells("colData1").Value) = "24", 60000)
+            oMain.Invoke(Sub()
+                             Assert.Equal("PLATE-7", oMain.TabRack1.Text)
+                             Assert.Equal(6, oMain.dgRack1.ColumnCount)
+                             Assert.Equal(4, oMain.dgRack1.RowCount)
+                             Assert.Equal("S24-53", oMain.dgRack1.Rows(3).Cells(5).Value)
+                             oMain.txtRackIDFixed.Text = "FIXED-1"
+                             oMain.mnuRackIDFixed.PerformClick()
+                             oMain.btnScan.PerformClick()
+                         End Sub)
+            ProgramHost.WaitUntil(oMain, Function() CStr(oMain.dgResults1.Rows(0).Cells("colData1").Value) = "24", 60000)
+            Assert.Equal("FIXED-1", CStr(oMain.Invoke(Function() oMain.TabRack1.Text)))
+        End Using
+    End Sub
+
 End Class
