@@ -5,6 +5,7 @@
 // Stopped as the graph starts and stops, and runs the decoder over the image when it starts.
 using System;
 using System.Drawing;
+using System.Drawing.Drawing2D;
 using System.Threading;
 using System.Windows.Forms;
 
@@ -95,10 +96,7 @@ namespace AxMVSmartControl
         {
             Bitmap image = Image;
             if (image == null) { byData = new byte[0]; pWidth = pHeight = pBitsPerPixel = 0; return; }
-            var data = new byte[image.Width * image.Height];
-            for (int y = 0; y < image.Height; y++)
-                for (int x = 0; x < image.Width; x++)
-                    data[y * image.Width + x] = (byte)(image.GetPixel(x, y).GetBrightness() * 255);
+            byte[] data = SteribarDecoder.CSteribarDecoder.Luminance(image);
             byData = data; pWidth = image.Width; pHeight = image.Height; pBitsPerPixel = 8;
         }
 
@@ -168,7 +166,9 @@ namespace AxMVSmartControl
             control.Invalidate();
             Bitmap image = FileSource.Image == null ? null : (Bitmap)FileSource.Image.Clone();
             Rectangle area = Zoom.Area;
-            if (image != null) ThreadPool.QueueUserWorkItem(_ => { using (image) decoder.Run(image, area); });
+            InterpolationMode interpolation = Zoom.Interpolation == MVZoom.MVZoomInterpolations.MVZoomInterpNearest ? InterpolationMode.NearestNeighbor
+                : Zoom.Interpolation == MVZoom.MVZoomInterpolations.MVZoomInterpLinear ? InterpolationMode.Bilinear : InterpolationMode.HighQualityBicubic;
+            if (image != null) ThreadPool.QueueUserWorkItem(_ => { using (image) decoder.Run(image, area, interpolation); });
         }
 
         public void Stop()

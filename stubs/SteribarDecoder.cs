@@ -8,6 +8,7 @@
 using System;
 using System.Collections.Generic;
 using System.Drawing;
+using System.Drawing.Drawing2D;
 using System.Drawing.Imaging;
 using System.Runtime.InteropServices;
 using ZXing;
@@ -115,21 +116,34 @@ namespace SteribarDecoder
             return Math.Max(bands.Count, (int)Math.Round(length / pitch));
         }
 
-        // Decodes the image inside the zoom area (the whole image when the area holds several marks)
-        // and reports every tube found to the callback.
-        public void Run(Bitmap image, Rectangle zoomArea)
+        // Decodes the image. A zoom area of at least half the image leaves the whole rack to be
+        // decoded; a smaller one is zoomed, as the zoom filter shows it, up to the image's size (four times
+        // at most) and
+        // decoded as one tube.
+        public void Run(Bitmap image, Rectangle zoomArea, InterpolationMode interpolation)
         {
             ISteribarDecoderCallback3 target = callback;
             if (target == null) return;
-            byte[] gray = Luminance(image);
-            int width = image.Width;
             var whole = new Rectangle(0, 0, image.Width, image.Height);
             zoomArea.Intersect(whole);
-            if (zoomArea.Width > 0 && zoomArea.Height > 0 && Bands(gray, width, zoomArea, true).Count == 1 && Bands(gray, width, zoomArea, false).Count == 1)
+            if (zoomArea.Width > 0 && zoomArea.Height > 0 && (zoomArea.Width * 2 < image.Width || zoomArea.Height * 2 < image.Height))
             {
-                Report(target, gray, width, zoomArea, 0, 0);
+                float scale = Math.Min(4, Math.Min(image.Width / (float)zoomArea.Width, image.Height / (float)zoomArea.Height));
+                using (var zoomed = new Bitmap((int)(zoomArea.Width * scale), (int)(zoomArea.Height * scale)))
+                {
+                    using (var g = Graphics.FromImage(zoomed))
+                    {
+                        g.InterpolationMode = interpolation;
+                        g.DrawImage(image, new Rectangle(0, 0, zoomed.Width, zoomed.Height), zoomArea, GraphicsUnit.Pixel);
+                    }
+                    byte[] zoomedGray = Luminance(zoomed);
+                    var all = new Rectangle(0, 0, zoomed.Width, zoomed.Height);
+                    if (Bands(zoomedGray, zoomed.Width, all, true).Count > 0) Report(target, zoomedGray, zoomed.Width, all, 0, 0);
+                }
                 return;
             }
+            byte[] gray = Luminance(image);
+            int width = image.Width;
             int cols = Cells(Bands(gray, width, whole, true), whole.Width);
             int rows = Cells(Bands(gray, width, whole, false), whole.Height);
             for (int c = 0; c < cols; c++)

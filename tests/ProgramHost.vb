@@ -18,11 +18,13 @@ Public NotInheritable Class ProgramHost
     Private ReadOnly oThread As Thread
     Private ReadOnly oWatcher As Thread
     Private blStop As Boolean
+    Private ReadOnly aEarlierForms As Form()
 
     ''' <summary>
     ''' Starts with empty Config, Images and Buttons folders unless blKeepSettings.
     ''' </summary>
     Public Sub New(Optional ByVal blKeepSettings As Boolean = False)
+        aEarlierForms = OpenForms()
         If Not blKeepSettings Then
             For Each sFolder As String In {"Config", "Images", "Buttons"}
                 If Directory.Exists(AppFolder & "/" & sFolder) Then Directory.Delete(AppFolder & "/" & sFolder, True)
@@ -69,7 +71,7 @@ Public NotInheritable Class ProgramHost
     Public Function WaitForm(Of T As Form)(Optional ByVal iTimeout As Integer = 60000) As T
         Dim dtEnd As Date = Now.AddMilliseconds(iTimeout)
         Do While Now < dtEnd
-            Dim oForm As T = OpenForms().OfType(Of T).FirstOrDefault(Function(f) f.Visible)
+            Dim oForm As T = OpenForms().Except(aEarlierForms).OfType(Of T).FirstOrDefault(Function(f) f.Visible)
             If oForm IsNot Nothing Then Return oForm
             Thread.Sleep(100)
         Loop

@@ -11,14 +11,14 @@ Public Module RackImages
     ''' <summary>
     ''' A code image, 4 pixels a module; a damaged one has a white band across its middle.
     ''' </summary>
-    Public Function CodeImage(ByVal sCode As String, Optional ByVal blDamaged As Boolean = False) As Bitmap
+    Public Function CodeImage(ByVal sCode As String, Optional ByVal blDamaged As Boolean = False, Optional ByVal iModule As Integer = 4) As Bitmap
         Dim oMatrix As Common.BitMatrix = New Datamatrix.DataMatrixWriter().encode(sCode, BarcodeFormat.DATA_MATRIX, 0, 0)
-        Dim oImage As New Bitmap(oMatrix.Width * 4, oMatrix.Height * 4)
+        Dim oImage As New Bitmap(oMatrix.Width * iModule, oMatrix.Height * iModule)
         Using g As Graphics = Graphics.FromImage(oImage)
             g.Clear(Color.White)
             For y As Integer = 0 To oMatrix.Height - 1
                 For x As Integer = 0 To oMatrix.Width - 1
-                    If oMatrix(x, y) Then g.FillRectangle(Brushes.Black, x * 4, y * 4, 4, 4)
+                    If oMatrix(x, y) Then g.FillRectangle(Brushes.Black, x * iModule, y * iModule, iModule, iModule)
                 Next
             Next
             If blDamaged Then g.FillRectangle(Brushes.White, 0, oImage.Height \ 3, oImage.Width, oImage.Height \ 3)
@@ -28,7 +28,7 @@ Public Module RackImages
 
     ''' <summary>
     ''' Writes a bed image with aCodes (column, row) centred in the cells of the rack area
-    ''' rArea (inches); Nothing leaves a cell empty, a code starting with "!" is damaged.
+    ''' rArea (inches); Nothing leaves a cell empty, a code starting with "!" is damaged, one with "~" has one pixel a module.
     ''' </summary>
     Public Function MakeBed(ByVal aCodes(,) As String, ByVal rArea As RectangleF, Optional ByVal sizeInches As SizeF = Nothing) As String
         If sizeInches.IsEmpty Then sizeInches = New SizeF(4.5, 6.5)
@@ -41,7 +41,7 @@ Public Module RackImages
             For c As Integer = 0 To iCols - 1
                 For r As Integer = 0 To iRows - 1
                     If aCodes(c, r) Is Nothing Then Continue For
-                    Using oCode As Bitmap = CodeImage(aCodes(c, r).TrimStart("!"c), aCodes(c, r).StartsWith("!"))
+                    Using oCode As Bitmap = CodeImage(aCodes(c, r).TrimStart("!"c, "~"c), aCodes(c, r).StartsWith("!"), If(aCodes(c, r).StartsWith("~"), 1, 4))
                         g.DrawImageUnscaled(oCode, CInt(rArea.X * Dpi + (c + 0.5) * fCellW - oCode.Width / 2), CInt(rArea.Y * Dpi + (r + 0.5) * fCellH - oCode.Height / 2))
                     End Using
                 Next

@@ -239,10 +239,7 @@ Partial Public Class frmMain
         oStatus.StringStatus = "Ready"
         ChangeScanIcon(False)
         mnuSystemScan.Enabled = True
-        If server IsNot Nothing Then
-            server.p1DData = GetRemoting1DData()
-            server.p2DData = GetRemoting2DData()
-        End If
+        StartZoomPass()
     End Sub
 
     ''' <summary>
@@ -255,6 +252,10 @@ Partial Public Class frmMain
         dgResults1.Rows(0).Cells("colData1").Value = oResults1.Reads
         dgResults1.Rows(1).Cells("colData1").Value = oResults1.NoReads
         dgResults1.Rows(2).Cells("colData1").Value = oResults1.NoTubes
+        If server IsNot Nothing Then
+            server.p1DData = GetRemoting1DData()
+            server.p2DData = GetRemoting2DData()
+        End If
         lblDecodeTime.Text = "Scan: " & ((tScanEnd - tStart) * 0.001).ToString("0.00") & " s  Decode: " & ((tEnd - tScanEnd) * 0.001).ToString("0.00") & " s"
     End Sub
 
@@ -265,6 +266,130 @@ Partial Public Class frmMain
         iMaxCurrentRack = 1
         CType(mvSmart1.GetOcx(), MVSmartControl.IMVSCFullScreen).FullScreen = blMax
         fClose.Visible = blMax
+    End Sub
+
+#End Region
+
+#Region " Zoom Pass and Exports "
+
+    Private lZoomTubes As New List(Of Point)
+    Private sZoomCode As String = String.Empty
+
+    ''' <summary>
+    ''' Goes back over the No Read tubes one by one in the zoom view, unless Disable Zoom is
+    ''' checked; the exports run when the pass ends, or at once when there is none.
+    ''' </summary>
+    Private Sub StartZoomPass()
+        lZoomTubes.Clear()
+        If Not mnuConfigDisableZoom.Checked Then
+            For iCol As Integer = 0 To aRack1.GetUpperBound(0)
+                For iRow As Integer = 0 To aRack1.GetUpperBound(1)
+                    If aRack1(iCol, iRow) = txtNoRead.Text Then lZoomTubes.Add(New Point(iCol, iRow))
+                Next
+            Next
+        End If
+        If lZoomTubes.Count = 0 Then
+            ExportRack()
+            Return
+        End If
+        ChangeScanIcon(True)
+        ShowStatus("Zooming on unread tubes")
+        blZoomLoaded = False
+        ZoomNextTube()
+    End Sub
+
+    ''' <summary>
+    ''' Sets the zoom area on the next unread tube's cell and starts the zoom view.
+    ''' </summary>
+    Private Sub ZoomNextTube()
+        Dim oGraph As MVSmartControl.IMVSCFilterGraph = CType(mvSmartZoom.GetOcx(), MVSmartControl.IMVSCFilterGraph)
+        oGraph.Stop()
+        If blCancelZoom OrElse lZoomTubes.Count = 0 Then
+            EndZoomPass()
+            Return
+        End If
+        If Not blZoomLoaded Then
+            CType(oGraph.GetFilter("FileSource"), MVImageFileSource.CMVImageFileSource).ImageFile = sImagesFolder & "\" & sImageName
+            Dim oZoom As MVZoom.IMVZoom = CType(oGraph.GetFilter("MV Zoom"), MVZoom.IMVZoom)
+            Dim iX, iY As Integer
+            oZoom.GetZoomArea(iX, iY, iMaxWidth, iMaxHeight)
+            iMinLeft = iX
+            blZoomLoaded = True
+        End If
+        Dim sCellWidth As Single = iMaxWidth / (aRack1.GetUpperBound(0) + 1)
+        Dim sCellHeight As Single = iMaxHeight / (aRack1.GetUpperBound(1) + 1)
+        iCentreX = CInt(iMinLeft + (lZoomTubes(0).X + 0.5) * sCellWidth)
+        iCentreY = CInt((lZoomTubes(0).Y + 0.5) * sCellHeight)
+        CType(oGraph.GetFilter("MV Zoom"), MVZoom.IMVZoom).PutZoomArea(CInt(iCentreX - sCellWidth / 2), CInt(iCentreY - sCellHeight / 2), CInt(sCellWidth), CInt(sCellHeight))
+        blSkipZoom = False
+        blZoomCodeDone = False
+        iTryCount = 0
+        timZoomCode.Interval = 100
+        timZoomCode.Enabled = True
+        oGraph.Start()
+    End Sub
+
+    Private Sub mvSmartZoom_Started(ByVal sender As Object, ByVal e As EventArgs) Handles mvSmartZoom.Started
+        Dim oDecoder As SteribarDecoder.CSteribarDecoder = CType(CType(mvSmartZoom.GetOcx(), MVSmartControl.IMVSCFilterGraph).GetFilter("Decoder"), SteribarDecoder.CSteribarDecoder)
+        oDecoder.Enable(SteribarDecoder.SymbolType.Symbol36F, True)
+        oDecoder.SetInterface(oCallbackZoom)
+    End Sub
+
+    ''' <summary>
+    ''' Raised off the UI thread; timZoomCode takes the code on.
+    ''' </summary>
+    Private Sub oCallbackZoom_GotCode(ByVal sCode As String) Handles oCallbackZoom.GotCode
+        If String.IsNullOrEmpty(sCode) Then Return
+        sZoomCode = sCode
+        blZoomCodeDone = True
+    End Sub
+
+    ''' <summary>
+    ''' Puts a zoomed code into its cell, and moves on after a code, a skip or three seconds.
+    ''' </summary>
+    Private Sub timZoomCode_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles timZoomCode.Tick
+        Try
+            iTryCount += 1
+            If blZoomCodeDone Then aRack1(lZoomTubes(0).X, lZoomTubes(0).Y) = sZoomCode
+            If blZoomCodeDone OrElse blSkipZoom OrElse blCancelZoom OrElse iTryCount >= 30 Then
+                timZoomCode.Enabled = False
+                If lZoomTubes.Count > 0 Then lZoomTubes.RemoveAt(0)
+                ZoomNextTube()
+            End If
+        Catch ex As Exception
+            timZoomCode.Enabled = False
+            Trace.TraceError(MethodBase.GetCurrentMethod.ToString & " Error is: " & ex.Message)
+        End Try
+    End Sub
+
+    Private Sub EndZoomPass()
+        timZoomCode.Enabled = False
+        ChangeScanIcon(False)
+        ShowResults()
+        ShowStatus("Finished")
+        If Not blcancelZoomExport Then ExportRack()
+    End Sub
+
+    ''' <summary>
+    ''' Sends the rack shown to every checked export; a failing export does not stop the next.
+    ''' </summary>
+    Private Sub ExportRack()
+        Dim sRackID As String = lblRackID1.Text
+        Dim aData(,) As String = oResults1.GetRack
+        Dim aExports() As Object = {If(mnuExportCSV.Checked, oCSVControl, Nothing), If(mnuExportVMCSV.Checked, oVMCSV, Nothing), _
+                                    If(mnuExportXML.Checked, oXML, Nothing), If(mnuExportXL.Checked, oXL, Nothing), _
+                                    If(mnuExportCOM.Checked, oCOM, Nothing), If(mnuExportODBC.Checked, oODBC, Nothing)}
+        For Each oExport As Object In aExports
+            If oExport Is Nothing Then Continue For
+            Try
+                oExport.RackID = sRackID
+                oExport.RackData = aData
+                oExport.SendRack()
+            Catch ex As Exception
+                Trace.TraceError(MethodBase.GetCurrentMethod.ToString & " Error is: " & ex.Message)
+                MessageBox.Show("Export failed: " & ex.Message, "Export", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            End Try
+        Next
     End Sub
 
 #End Region
