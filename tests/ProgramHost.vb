@@ -146,8 +146,8 @@ Public NotInheritable Class ProgramHost
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
-            If OpenForms().OfType(Of frmLogin).Any(Function(f) f.Visible) Then StartAsAdmin()
-            Dim oMain As frmMain = OpenForms().OfType(Of frmMain).FirstOrDefault()
+            If OpenForms().Except(aEarlierForms).OfType(Of frmLogin).Any(Function(f) f.Visible) Then StartAsAdmin()
+            Dim oMain As frmMain = OpenForms().Except(aEarlierForms).OfType(Of frmMain).FirstOrDefault()
             If oMain IsNot Nothing Then oMain.Invoke(Sub() Application.Exit())
         Catch ex As Exception
         End Try

@@ -111,7 +111,7 @@ Public Class cCOMPort
 
     ''' <summary>
     ''' Writes the rack ID line, then "A01,code" and so on, row by row; RackData is indexed
-    ''' (column, row) with row 0 as row A.
+    ''' (column, row) with row A last, as the other exports read it.
     ''' </summary>
     Public Sub SendRack()
         Try
@@ -119,7 +119,7 @@ Public Class cCOMPort
             oPort.Write(sRackID & vbCrLf)
             For iRow As Integer = 0 To sRackData.GetUpperBound(1)
                 For iCol As Integer = 0 To sRackData.GetUpperBound(0)
-                    oPort.Write(Chr(65 + iRow) & (iCol + 1).ToString("00") & "," & sRackData(iCol, iRow) & vbCrLf)
+                    oPort.Write(Chr(65 + iRow) & (iCol + 1).ToString("00") & "," & sRackData(iCol, sRackData.GetUpperBound(1) - iRow) & vbCrLf)
                 Next
             Next
         Catch ex As Exception

@@ -76,7 +76,7 @@ Public Class cXML
     End Property
 
     ''' <summary>
-    ''' Writes the rack file; RackData is indexed (column, row) with row 0 as row A.
+    ''' Writes the rack file; RackData is indexed (column, row) with row A last, as the other exports read it.
     ''' </summary>
     Public Sub SendRack()
         Try
@@ -95,7 +95,7 @@ Public Class cXML
                 For iCol As Integer = 0 To sRackData.GetUpperBound(0)
                     Dim xTube As XmlElement = xDoc.CreateElement("Tube")
                     xTube.SetAttribute("Location", Chr(65 + iRow) & (iCol + 1).ToString("00"))
-                    xTube.InnerText = sRackData(iCol, iRow)
+                    xTube.InnerText = sRackData(iCol, sRackData.GetUpperBound(1) - iRow)
                     xRack.AppendChild(xTube)
                 Next
             Next

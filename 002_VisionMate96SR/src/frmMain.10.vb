@@ -372,10 +372,11 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' Sends the rack shown to every checked export; a failing export does not stop the next.
+    ''' The exports read row A from the last row index, as GetRemoting2DData lays the rack out.
     ''' </summary>
     Private Sub ExportRack()
         Dim sRackID As String = lblRackID1.Text
-        Dim aData(,) As String = oResults1.GetRack
+        Dim aData(,) As String = GetRemoting2DData()
         Dim aExports() As Object = {If(mnuExportCSV.Checked, oCSVControl, Nothing), If(mnuExportVMCSV.Checked, oVMCSV, Nothing), _
                                     If(mnuExportXML.Checked, oXML, Nothing), If(mnuExportXL.Checked, oXL, Nothing), _
                                     If(mnuExportCOM.Checked, oCOM, Nothing), If(mnuExportODBC.Checked, oODBC, Nothing)}
