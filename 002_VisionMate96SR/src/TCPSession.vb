@@ -180,9 +180,9 @@ Public Class TCPSession
         Try
             With oTCPSettings
                 If scommand.Length > 0 Then
-                    ' Commands are keyed by their first character only. The rest of the text is an
+                    ' Commands are keyed by their first character, except the word hello. The rest of the text is an
                     ' argument.
-                    Select Case scommand.Substring(0, 1)
+                    Select Case If(scommand.ToLower = "hello", scommand, scommand.Substring(0, 1))
                         Case "HELLO"
                             RaiseEvent GotHello()
                         Case "hello"
