@@ -2,12 +2,12 @@ Option Strict On
 
 Module modGlobal
 
-    'Folders
-    Public ReadOnly sAppFolder As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Brimerel\VisionMate SR"
-    Public sConfigFolder As String = sAppFolder & "\Config"
-    Public sTraceFolder As String = sAppFolder & "\Trace"
-    Public sImagesFolder As String = sAppFolder & "\Images"
-    Public sButtonsFolder As String = sAppFolder & "\Buttons"
+    'Folders, with the system's own separator, which the Buttons folder's watcher needs
+    Public ReadOnly sAppFolder As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Brimerel", "VisionMate SR")
+    Public sConfigFolder As String = IO.Path.Combine(sAppFolder, "Config")
+    Public sTraceFolder As String = IO.Path.Combine(sAppFolder, "Trace")
+    Public sImagesFolder As String = IO.Path.Combine(sAppFolder, "Images")
+    Public sButtonsFolder As String = IO.Path.Combine(sAppFolder, "Buttons")
 
     'Shared objects
     Public tSwitch As TraceSwitch
