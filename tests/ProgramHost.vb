@@ -21,10 +21,15 @@ Public NotInheritable Class ProgramHost
     Private ReadOnly aEarlierForms As Form()
 
     ''' <summary>
-    ''' Starts with empty Config, Images and Buttons folders unless blKeepSettings.
+    ''' Starts as a new process would, with empty Config, Images and Buttons folders unless blKeepSettings.
     ''' </summary>
     Public Sub New(Optional ByVal blKeepSettings As Boolean = False)
         aEarlierForms = OpenForms()
+        modGlobal.oStatus = New cStatus
+        modGlobal.oTCPSettings = New TCPCommands
+        modGlobal.oImageControl = New cImageControl
+        modGlobal.oRackSettings = New cRackSettings
+        modGlobal.oScanner = New cRackSettings
         If Not blKeepSettings Then
             For Each sFolder As String In {"Config", "Images", "Buttons"}
                 If Directory.Exists(AppFolder & "/" & sFolder) Then Directory.Delete(AppFolder & "/" & sFolder, True)

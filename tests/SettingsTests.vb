@@ -24,7 +24,6 @@ Public Class SettingsTests
             oMain.Invoke(Sub() oMain.Close())
             Assert.True(oHost.Ended())
         End Using
-        modGlobal.oImageControl = New cImageControl
         Using oHost As New ProgramHost(True)
             Dim oMain As frmMain = oHost.StartAsAdmin()
             Assert.Equal("Show", CStr(oMain.Invoke(Function() oMain.mnuShow.Text)))
