@@ -4,7 +4,8 @@
 // cell: the rows and columns come from the spacing of the dark code blocks, each cell that holds a
 // mark is decoded and reported to the callback (grid position, code, dimension, then background
 // contrast); an empty cell is not reported and a mark that cannot be read is reported with an
-// empty code. A zoom area that holds a single mark is decoded as one tube.
+// empty code. A zoom area smaller than half the image is zoomed and decoded as one tube. The
+// spacing needs two blocks along a side: an image with a single block is read as one cell.
 using System;
 using System.Collections.Generic;
 using System.Drawing;

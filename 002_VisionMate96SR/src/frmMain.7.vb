@@ -394,7 +394,7 @@ Partial Public Class frmMain
             If Not found Then
                 Dim vmChan As New TcpChannel(props, clientProv, serverProv)
                 'Register the channel to the system
-                ChannelServices.RegisterChannel(vmChan, True)
+                ChannelServices.RegisterChannel(vmChan, Type.GetType("Mono.Runtime") Is Nothing)
                 RemotingConfiguration.RegisterWellKnownServiceType(GetType(VMControl.VMControl), "VMHS", WellKnownObjectMode.Singleton)
             End If
             Init()
@@ -433,7 +433,7 @@ Partial Public Class frmMain
 
             If Not found Then
                 vmhs = New TcpChannel(props, clientProv, serverProv)
-                ChannelServices.RegisterChannel(vmhs, True)
+                ChannelServices.RegisterChannel(vmhs, Type.GetType("Mono.Runtime") Is Nothing)
             End If
         Catch ex As Exception
             Trace.TraceError(MethodBase.GetCurrentMethod.Name & " Error is: " & ex.Message)
