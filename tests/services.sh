@@ -25,3 +25,8 @@ Database=vmsr
 Socket=/run/mysqld/mysqld.sock
 InitStmt=SET sql_mode='MSSQL'
 INI
+# CUPS with a PDF printer as the default printer; its pages land in ~/PDF.
+pgrep -x cupsd >/dev/null || cupsd
+for i in $(seq 1 10); do lpstat -r >/dev/null 2>&1 && break; sleep 1; done
+lpstat -p PDF >/dev/null 2>&1 || lpadmin -p PDF -E -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd 2>/dev/null
+lpadmin -d PDF

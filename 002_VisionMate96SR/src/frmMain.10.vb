@@ -248,6 +248,10 @@ Partial Public Class frmMain
     Private Sub ShowResults()
         oResults1.SetRack(aRack1, txtNoRead.Text, txtNoTube.Text)
         ShowGridResults(dgRack1, aRack1, oCurrentRack)
+        ' Mono's columns do not inherit the grid's style, which printing the grid draws with.
+        For Each oColumn As DataGridViewColumn In dgRack1.Columns
+            oColumn.DefaultCellStyle = dgRack1.DefaultCellStyle.Clone()
+        Next
         ShowTableResults(txtResults1, aRack1, oCurrentRack)
         dgResults1.Rows(0).Cells("colData1").Value = oResults1.Reads
         dgResults1.Rows(1).Cells("colData1").Value = oResults1.NoReads

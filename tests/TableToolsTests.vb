@@ -1,0 +1,129 @@
+Imports System.Diagnostics
+
+Public Class TableToolsTests
+
+    ''' <summary>Starts the program behind the hardware check and scans a 6 x 4 rack of codes.</summary>
+    Private Shared Function ScanRack(ByVal oHost As ProgramHost) As frmMain
+        Dim aCodes(5, 3) As String
+        For c As Integer = 0 To 5
+            For r As Integer = 0 To 3
+                aCodes(c, r) = "Q" & c & r
+            Next
+        Next
+        aCodes(3, 2) = "00742"
+        Dim oMain As frmMain = oHost.StartAsAdmin()
+        ProgramHost.BeginBehindHardwareCheck(oMain, MakeBed(aCodes, New RectangleF(0.87, 1.29, 2.84, 4.25)))
+        oMain.Invoke(Sub()
+                         oMain.cboRackSize1.SelectedIndex = 2
+                         oMain.txtRackIDFixed.Text = "PRINT-ME"
+                         oMain.mnuRackIDFixed.PerformClick()
+                         oMain.btnScan.PerformClick()
+                     End Sub)
+        ProgramHost.WaitUntil(oMain, Function() CStr(oMain.dgResults1.Rows(0).Cells("colData1").Value) = "24", 60000)
+        Return oMain
+    End Function
+
+    Private Shared Function PdfText(ByVal sPdf As String) As String
+        Dim oInfo As New ProcessStartInfo("pdftotext", """" & sPdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using oProcess As Process = Process.Start(oInfo)
+            Dim sText As String = oProcess.StandardOutput.ReadToEnd()
+            oProcess.WaitForExit()
+            Return sText
+        End Using
+    End Function
+
+    Private Shared Function NewPdf(ByVal aBefore() As String) As String
+        Dim sFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
+        Dim dtEnd As Date = Now.AddSeconds(30)
+        Do While Now < dtEnd
+            Dim aNew() As String = If(Directory.Exists(sFolder), Directory.GetFiles(sFolder, "*.pdf").Except(aBefore).ToArray(), New String() {})
+            If aNew.Length > 0 Then
+                Threading.Thread.Sleep(1000)
+                Return aNew(0)
+            End If
+            Threading.Thread.Sleep(200)
+        Loop
+        Throw New TimeoutException("No PDF was printed")
+    End Function
+
+    Private Shared Function PdfFiles() As String()
+        Dim sFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
+        Return If(Directory.Exists(sFolder), Directory.GetFiles(sFolder, "*.pdf"), New String() {})
+    End Function
+
+    <Fact>
+    Public Sub TableOrdersCopySearchAndPrintsOfTableAndGrid()
+        Using oHost As New ProgramHost
+            Dim oMain As frmMain = ScanRack(oHost)
+            oMain.Invoke(Sub()
+                             oMain.btnTableCols.PerformClick()
+                             Assert.StartsWith(vbNewLine & "Column" & vbTab & "Row" & vbTab & "Code" & vbNewLine & "01" & vbTab & "A" & vbTab & "Q00" & vbNewLine & "01" & vbTab & "B" & vbTab & "Q01", oMain.txtResults1.Text)
+                             Assert.False(oMain.btnTableRows.Checked)
+                             oMain.btnTableRows.PerformClick()
+                             Assert.StartsWith(vbNewLine & "Row" & vbTab & "Column" & vbTab & "Code" & vbNewLine & "A" & vbTab & "01" & vbTab & "Q00" & vbNewLine & "A" & vbTab & "02" & vbTab & "Q10", oMain.txtResults1.Text)
+                             oMain.btnTableCodesCopy.PerformClick()
+                             Assert.StartsWith("Q00" & vbCr & vbLf & "Q10" & vbCr & vbLf, Clipboard.GetText())
+                             oMain.txtTableSearch.Text = "q21"
+                             oMain.btnTableSearch.PerformClick()
+                             Assert.Equal("Q21", oMain.txtResults1.SelectedText)
+                             oMain.btnTableCut.PerformClick()
+                             Assert.Equal("Q21", Clipboard.GetText())
+                             Assert.DoesNotContain("Q21", oMain.txtResults1.Text)
+                             oMain.txtTableSearch.Text = "NOPE"
+                             oMain.btnTableSearch.PerformClick()
+                         End Sub)
+            Assert.Contains("Search text was not found.", oHost.Messages)
+            Dim aBefore() As String = PdfFiles()
+            oMain.Invoke(Sub() oMain.btnTablePrint.PerformClick())
+            Dim sTablePdf As String = NewPdf(aBefore)
+            Assert.Contains("Q53", PdfText(sTablePdf))
+            aBefore = PdfFiles()
+            oMain.BeginInvoke(Sub() oMain.ToolStripMenuItem2.PerformClick())
+            Dim oPrintDialog As Form = Nothing
+            Dim dtEnd As Date = Now.AddSeconds(20)
+            Do While oPrintDialog Is Nothing AndAlso Now < dtEnd
+                oPrintDialog = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Visible AndAlso f.GetType.Name = "DialogForm")
+                Threading.Thread.Sleep(200)
+            Loop
+            oPrintDialog.Invoke(Sub() oPrintDialog.DialogResult = DialogResult.OK)
+            Assert.Contains("Rack ID PRINT-ME", PdfText(NewPdf(aBefore)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TubeSearchAboutAndShutdown()
+        Using oHost As New ProgramHost
+            Dim oMain As frmMain = ScanRack(oHost)
+            oMain.Invoke(Sub() oMain.mnuSearch.PerformClick())
+            Dim oSearch As frmSearch = oHost.WaitForm(Of frmSearch)()
+            oSearch.Invoke(Sub()
+                               oSearch.txtFindTube.Text = "q21"
+                               oSearch.btnFindTube.PerformClick()
+                               Assert.Equal("Location: B:3", oSearch.lblResult.Text)
+                               Assert.True(oMain.dgRack1.Rows(1).Cells(2).Selected)
+                               oSearch.txtFindTube.Text = "742"
+                               oSearch.btnFindTube.PerformClick()
+                               Assert.Equal("Tube Not Found", oSearch.lblResult.Text)
+                               oSearch.chkIgnoreLeadingZeros.Checked = True
+                               oSearch.btnFindTube.PerformClick()
+                               Assert.Equal("Location: C:4", oSearch.lblResult.Text)
+                               oSearch.txtFindTube.Text = ""
+                               oSearch.btnFindTube.PerformClick()
+                               Assert.Equal("Location: C:4", oSearch.lblResult.Text)
+                               oSearch.Close()
+                           End Sub)
+            oMain.BeginInvoke(Sub() oMain.mnuAbout.PerformClick())
+            Dim oAbout As frmSplash = oHost.WaitForm(Of frmSplash)()
+            ProgramHost.WaitUntil(oAbout, Function() Not oAbout.timFade.Enabled)
+            oAbout.Invoke(Sub() GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oAbout.PictureBox1, New Object() {EventArgs.Empty}))
+            ProgramHost.WaitUntil(oMain, Function() oAbout.IsDisposed OrElse Not oAbout.Visible, 30000)
+            oHost.Answer = DialogResult.No
+            oMain.Invoke(Sub() oMain.btnShutDown.PerformClick())
+            Assert.False(oHost.Ended(2000))
+            oHost.Answer = DialogResult.Yes
+            oMain.BeginInvoke(Sub() oMain.btnShutDown.PerformClick())
+            Assert.True(oHost.Ended())
+        End Using
+    End Sub
+
+End Class
