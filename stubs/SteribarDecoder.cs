@@ -119,7 +119,7 @@ namespace SteribarDecoder
 
         // Decodes the image. A zoom area of at least half the image leaves the whole rack to be
         // decoded; a smaller one is zoomed, as the zoom filter shows it, up to the image's size (four times
-        // at most) and
+        // at most, by a whole factor) and
         // decoded as one tube.
         public void Run(Bitmap image, Rectangle zoomArea, InterpolationMode interpolation)
         {
@@ -129,7 +129,7 @@ namespace SteribarDecoder
             zoomArea.Intersect(whole);
             if (zoomArea.Width > 0 && zoomArea.Height > 0 && (zoomArea.Width * 2 < image.Width || zoomArea.Height * 2 < image.Height))
             {
-                float scale = Math.Min(4, Math.Min(image.Width / (float)zoomArea.Width, image.Height / (float)zoomArea.Height));
+                float scale = (float)Math.Max(1, Math.Floor(Math.Min(4, Math.Min(image.Width / (float)zoomArea.Width, image.Height / (float)zoomArea.Height))));
                 using (var zoomed = new Bitmap((int)(zoomArea.Width * scale), (int)(zoomArea.Height * scale)))
                 {
                     using (var g = Graphics.FromImage(zoomed))

@@ -29,6 +29,8 @@ Public Class ZoomTests
         Assert.Equal("No Read", CStr(oMain.Invoke(Function() oMain.dgRack1.Rows(1).Cells(2).Value)))
         oDuringZoom()
         ProgramHost.WaitUntil(oMain, Function() Not oMain.btnZoomSkip.Visible, 60000)
+        ' The pass ends with the results shown again, then the exports.
+        Threading.Thread.Sleep(2000)
         Return CStr(oMain.Invoke(Function() oMain.dgRack1.Rows(1).Cells(2).Value))
     End Function
 
