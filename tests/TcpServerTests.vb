@@ -6,10 +6,14 @@ Public Class TcpServerTests
     Private Const Port As Integer = 18123
 
     ''' <summary>Sends one command ending in a carriage return and returns what comes back.</summary>
-    Private Shared Function Ask(ByVal oStream As NetworkStream, ByVal sCommand As String, Optional ByVal iWait As Integer = 700) As String
+    Private Shared Function Ask(ByVal oStream As NetworkStream, ByVal sCommand As String) As String
         Dim aCommand() As Byte = Encoding.ASCII.GetBytes(sCommand & vbCr)
         oStream.Write(aCommand, 0, aCommand.Length)
-        Threading.Thread.Sleep(iWait)
+        Dim dtEnd As Date = Now.AddSeconds(5)
+        Do Until oStream.DataAvailable OrElse Now > dtEnd
+            Threading.Thread.Sleep(50)
+        Loop
+        Threading.Thread.Sleep(300)
         Dim sReply As New StringBuilder
         Dim aBuffer(4095) As Byte
         Do While oStream.DataAvailable
@@ -56,7 +60,7 @@ Public Class TcpServerTests
                 Assert.Equal("OKF24", Ask(oStream, "F"))
                 Assert.Equal("OKG0", Ask(oStream, "G"))
                 Assert.Equal("OKJReady", Ask(oStream, "J"))
-                Dim sData As String = Ask(oStream, "D", 1500)
+                Dim sData As String = Ask(oStream, "D")
                 Assert.StartsWith("OKD", sData)
                 Assert.Contains("T53", sData)
             End Using

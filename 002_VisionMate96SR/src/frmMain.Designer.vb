@@ -517,7 +517,7 @@ Partial Class frmMain
         Me.dgRack1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.dgRack1.AllowUserToAddRows = False
         Me.dgRack1.ReadOnly = True
-        Me.dgRack1.DefaultCellStyle.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!)
+        Me.dgRack1.DefaultCellStyle.Font = New System.Drawing.Font("Arial", 8.25!)
         Me.dgRack1.DefaultCellStyle.ForeColor = System.Drawing.SystemColors.ControlText
         Me.dgRack1.RowHeadersDefaultCellStyle.Font = Me.dgRack1.DefaultCellStyle.Font
         Me.dgRack1.RowHeadersDefaultCellStyle.ForeColor = System.Drawing.SystemColors.ControlText
