@@ -575,7 +575,7 @@ Partial Class frmMain
         Me.SplitContainer1.SplitterDistance = 110
         Me.txtResults1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.txtResults1.Multiline = True
-        Me.txtResults1.ScrollBars = System.Windows.Forms.ScrollBars.Both
+        Me.txtResults1.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
         Me.txtResults1.Font = New System.Drawing.Font("Courier New", 9.0!)
         Me.SplitContainer1.Panel1.Controls.Add(Me.dgResults1)
         Me.SplitContainer1.Panel2.Controls.Add(Me.txtResults1)
