@@ -129,6 +129,7 @@ namespace AxMVSmartControl
         readonly LinearFilter linear = new LinearFilter();
         readonly SteribarDecoder.CSteribarDecoder decoder = new SteribarDecoder.CSteribarDecoder();
         DockStyle normalDock;
+        Control normalParent;
         bool fullScreen;
 
         internal FilterGraph(AxMVSmartControl control)
@@ -185,8 +186,20 @@ namespace AxMVSmartControl
             {
                 if (value == fullScreen) return;
                 fullScreen = value;
-                if (value) { normalDock = control.Dock; control.Dock = DockStyle.Fill; control.BringToFront(); }
-                else control.Dock = normalDock;
+                if (value)
+                {
+                    normalParent = control.Parent;
+                    normalDock = control.Dock;
+                    Form form = control.FindForm();
+                    if (form != null) control.Parent = form;
+                    control.Dock = DockStyle.Fill;
+                    control.BringToFront();
+                }
+                else
+                {
+                    if (normalParent != null) control.Parent = normalParent;
+                    control.Dock = normalDock;
+                }
             }
         }
     }

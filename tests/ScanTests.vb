@@ -22,10 +22,13 @@ Public Class ScanTests
         Using oHost As New ProgramHost
             Dim oMain As frmMain = oHost.StartAsAdmin()
             ProgramHost.BeginBehindHardwareCheck(oMain, MakeBed(Rack96(), Rack96Area))
+            Dim oClose As frmClose = CType(ProgramHost.GetField(oMain, "_fClose"), frmClose)
             oMain.Invoke(Sub()
                              oMain.cboRackSize1.SelectedIndex = 0
+                             oMain.btnFullScreenDecoding.PerformClick()
                              oMain.btnScan.PerformClick()
                          End Sub)
+            ProgramHost.WaitUntil(oMain, Function() oClose.Visible AndAlso oMain.mvSmart1.Parent Is oMain)
             ProgramHost.WaitUntil(oMain, Function() oMain.dgResults1.Rows(0).Cells("colData1").Value IsNot Nothing AndAlso oMain.dgResults1.Rows(0).Cells("colData1").Value.ToString <> "", 60000)
             oMain.Invoke(Sub()
                              Dim dg As DataGridView = oMain.dgRack1
@@ -44,6 +47,8 @@ Public Class ScanTests
                              Assert.Contains("A" & vbTab & "02" & vbTab & "TB0008", oMain.txtResults1.Text)
                              Assert.StartsWith("Scan:", oMain.lblDecodeTime.Text)
                              Assert.Equal(oMain.lblRackID1.Text, oMain.TabRack1.Text)
+                             Assert.False(oClose.Visible)
+                             Assert.IsNotType(Of frmMain)(oMain.mvSmart1.Parent)
                          End Sub)
         End Using
     End Sub
