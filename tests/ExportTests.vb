@@ -27,12 +27,7 @@ Public Class ExportTests
             oOdbc.Open()
             Call New OdbcCommand("DELETE FROM Tubes", oOdbc).ExecuteNonQuery()
         End Using
-        Dim aCodes(5, 3) As String
-        For c As Integer = 0 To 5
-            For r As Integer = 0 To 3
-                aCodes(c, r) = "E" & c & r
-            Next
-        Next
+        Dim aCodes(,) As String = RackCodes(6, 4, "E")
         GemBox.Spreadsheet.SpreadsheetInfo.SetLicense("FREE-LIMITED-KEY")
         Using oHost As New ProgramHost
             Dim oMain As frmMain = oHost.StartAsAdmin()

@@ -8,6 +8,17 @@ Public Module RackImages
 
     Public Const Dpi As Integer = 300
 
+    ''' <summary>A rack of codes: the prefix, then the column and row digits.</summary>
+    Public Function RackCodes(ByVal iCols As Integer, ByVal iRows As Integer, ByVal sPrefix As String) As String(,)
+        Dim aCodes(iCols - 1, iRows - 1) As String
+        For c As Integer = 0 To iCols - 1
+            For r As Integer = 0 To iRows - 1
+                aCodes(c, r) = sPrefix & c & r
+            Next
+        Next
+        Return aCodes
+    End Function
+
     ''' <summary>
     ''' A code image, 4 pixels a module; a damaged one has a white band across its middle.
     ''' </summary>

@@ -55,12 +55,7 @@ Public Class ScanTests
 
     <Fact>
     Public Sub RackIDAskedBeforeOrFixedNamesTheScanOfA24Rack()
-        Dim aCodes(5, 3) As String
-        For c As Integer = 0 To 5
-            For r As Integer = 0 To 3
-                aCodes(c, r) = "S24-" & c & r
-            Next
-        Next
+        Dim aCodes(,) As String = RackCodes(6, 4, "S24-")
         Using oHost As New ProgramHost
             Dim oMain As frmMain = oHost.StartAsAdmin()
             ProgramHost.BeginBehindHardwareCheck(oMain, MakeBed(aCodes, Rack96Area))

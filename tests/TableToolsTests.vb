@@ -4,12 +4,7 @@ Public Class TableToolsTests
 
     ''' <summary>Starts the program behind the hardware check and scans a 6 x 4 rack of codes.</summary>
     Private Shared Function ScanRack(ByVal oHost As ProgramHost) As frmMain
-        Dim aCodes(5, 3) As String
-        For c As Integer = 0 To 5
-            For r As Integer = 0 To 3
-                aCodes(c, r) = "Q" & c & r
-            Next
-        Next
+        Dim aCodes(,) As String = RackCodes(6, 4, "Q")
         aCodes(3, 2) = "00742"
         Dim oMain As frmMain = oHost.StartAsAdmin()
         ProgramHost.BeginBehindHardwareCheck(oMain, MakeBed(aCodes, New RectangleF(0.87, 1.29, 2.84, 4.25)))

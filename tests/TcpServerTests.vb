@@ -24,12 +24,7 @@ Public Class TcpServerTests
 
     <Fact>
     Public Sub ServerOnLoopbackAnswersCommandsAndSendsTheScannedRack()
-        Dim aCodes(5, 3) As String
-        For c As Integer = 0 To 5
-            For r As Integer = 0 To 3
-                aCodes(c, r) = "T" & c & r
-            Next
-        Next
+        Dim aCodes(,) As String = RackCodes(6, 4, "T")
         Using oHost As New ProgramHost
             Dim oMain As frmMain = oHost.StartAsAdmin()
             ProgramHost.BeginBehindHardwareCheck(oMain, MakeBed(aCodes, New RectangleF(0.87, 1.29, 2.84, 4.25)))

@@ -8,12 +8,7 @@ Public Class ZoomTests
     ''' zoom pass runs, and returns B03 after it.
     ''' </summary>
     Private Shared Function ScanWithZoom(ByVal oMain As frmMain, ByVal sB03 As String, ByVal oDuringZoom As Action) As String
-        Dim aCodes(5, 3) As String
-        For c As Integer = 0 To 5
-            For r As Integer = 0 To 3
-                aCodes(c, r) = "Z" & c & r
-            Next
-        Next
+        Dim aCodes(,) As String = RackCodes(6, 4, "Z")
         aCodes(2, 1) = sB03
         Directory.CreateDirectory(CsvFolder)
         Array.ForEach(Directory.GetFiles(CsvFolder), AddressOf File.Delete)

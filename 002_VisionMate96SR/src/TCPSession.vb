@@ -95,7 +95,7 @@ Public Class TCPSession
                         Dim res As IAsyncResult = clientSocket.BeginReceive(buffer, 0, buffer.Length, SocketFlags.None, Nothing, Nothing)
 
 
-                        Dim success As Boolean = res.AsyncWaitHandle.WaitOne(50, False)
+                        Dim success As Boolean = res.AsyncWaitHandle.WaitOne()
                         'start an async read of the server
                         If success Then 'if we got some data lets process it
                             sBuffered = Encoding.ASCII.GetString(buffer, 0, buffer.Length - 1)
