@@ -64,8 +64,6 @@ namespace GemBox.Spreadsheet
     public class ExcelWorksheetCollection : IEnumerable<ExcelWorksheet>
     {
         internal readonly List<ExcelWorksheet> sheets = new List<ExcelWorksheet>();
-        public int Count { get { return sheets.Count; } }
-
         public ExcelWorksheet Add(string name)
         {
             var sheet = new ExcelWorksheet(name);

@@ -181,26 +181,22 @@ namespace SteribarDecoder
             double contrast = darkCount == 0 || lightCount == 0 ? 0 : (lightSum / (double)lightCount - darkSum / (double)darkCount) / 255.0;
             target.SetGridPosition(col, row);
             target.SetCode(result == null ? string.Empty : result.Text);
-            int dimension = result == null ? 0 : Dimension(result, pixels, cell.Width);
+            int dimension = result == null ? 0 : Dimension(pixels, cell.Width);
             target.SetCodeDimension(dimension, dimension);
             target.SetBackgroundContrast(contrast);
         }
 
-        // Modules along one side of a DataMatrix code: its width over the narrowest dark run of
-        // its solid bottom edge's neighbour, the dotted top edge.
-        static int Dimension(Result result, byte[] pixels, int width)
+        // Modules along one side of a DataMatrix code: its top edge alternates dark and light
+        // modules, so the side is twice the number of dark runs along the code's top row.
+        static int Dimension(byte[] pixels, int width)
         {
-            ResultPoint[] p = result.ResultPoints;
-            if (p == null || p.Length < 3) return 0;
-            float side = (float)Math.Sqrt(Math.Pow(p[0].X - p[1].X, 2) + Math.Pow(p[0].Y - p[1].Y, 2));
-            int top = (int)Math.Min(p[1].Y, p[2].Y) + 1, left = (int)p[1].X;
-            int run = int.MaxValue, current = 0;
-            for (int x = left; x < left + side && x < width && top * width + x < pixels.Length; x++)
-            {
-                if (pixels[top * width + x] < Dark) current++;
-                else if (current > 0) { run = Math.Min(run, current); current = 0; }
-            }
-            return run == int.MaxValue ? 0 : (int)Math.Round(side / run);
+            int top = -1;
+            for (int i = 0; i < pixels.Length && top < 0; i++) if (pixels[i] < Dark) top = i / width;
+            if (top < 0 || (top + 1) * width >= pixels.Length) return 0;
+            int runs = 0;
+            for (int x = 0; x < width; x++)
+                if (pixels[(top + 1) * width + x] < Dark && (x == 0 || pixels[(top + 1) * width + x - 1] >= Dark)) runs++;
+            return runs * 2;
         }
     }
 }
