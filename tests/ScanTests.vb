@@ -82,6 +82,7 @@ Public Class ScanTests
                          End Sub)
             ProgramHost.WaitUntil(oMain, Function() CStr(oMain.dgResults1.Rows(0).Cells("colData1").Value) = "24", 60000)
             Assert.Equal("FIXED-1", CStr(oMain.Invoke(Function() oMain.TabRack1.Text)))
+            Threading.Thread.Sleep(1500)
             oMain.Invoke(Sub()
                              oMain.ToolStripMenuItem3.PerformClick()
                              Assert.Equal("", CStr(oMain.dgResults1.Rows(0).Cells("colData1").Value))
