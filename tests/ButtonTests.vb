@@ -23,6 +23,8 @@ Public Class ButtonTests
             Dim oSingle As frmSingleTube = oHost.WaitForm(Of frmSingleTube)()
             oSingle.Invoke(Sub()
                                Assert.Equal("TUBE-42", oSingle.lblCode.Text)
+                               oSingle.btnCopy.PerformClick()
+                               Assert.Equal("TUBE-42", Clipboard.GetText())
                                oSingle.btnClose.PerformClick()
                            End Sub)
             ProgramHost.WaitUntil(oMain, Function() Directory.GetFiles(Path.Combine(ProgramHost.AppFolder, "Buttons")).Length = 0)

@@ -41,6 +41,17 @@ Public Class TableToolsTests
         Throw New TimeoutException("No PDF was printed")
     End Function
 
+    ''' <summary>Waits for the form that Mono shows for a common dialog (print, save).</summary>
+    Private Shared Function CommonDialogForm() As Form
+        Dim dtEnd As Date = Now.AddSeconds(20)
+        Do While Now < dtEnd
+            Dim oForm As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Visible AndAlso f.GetType.Name = "DialogForm")
+            If oForm IsNot Nothing Then Return oForm
+            Threading.Thread.Sleep(200)
+        Loop
+        Throw New TimeoutException("No dialog was shown")
+    End Function
+
     Private Shared Function PdfFiles() As String()
         Dim sFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
         Return If(Directory.Exists(sFolder), Directory.GetFiles(sFolder, "*.pdf"), New String() {})
@@ -68,20 +79,29 @@ Public Class TableToolsTests
                              oMain.btnTableSearch.PerformClick()
                          End Sub)
             Assert.Contains("Search text was not found.", oHost.Messages)
+            Dim sSaved As String = Path.Combine(Path.GetTempPath(), "PRINT-ME.txt")
+            File.Delete(sSaved)
+            oMain.BeginInvoke(Sub() oMain.btnTableSave.PerformClick())
+            Dim oSave As Form = CommonDialogForm()
+            oSave.Invoke(Sub()
+                             Dim aControls() As Control = oSave.Controls.Cast(Of Control).ToArray()
+                             Assert.Equal("Save Rack Table", oSave.Text)
+                             aControls.OfType(Of ComboBox).First(Function(c) c.Text = "PRINT-ME").Text = sSaved
+                             aControls.OfType(Of Button).First(Function(c) c.Text = "Save").PerformClick()
+                         End Sub)
+            ProgramHost.WaitUntil(oMain, Function() File.Exists(sSaved))
+            Assert.Equal(oMain.txtResults1.Text, File.ReadAllText(sSaved))
             Dim aBefore() As String = PdfFiles()
             oMain.Invoke(Sub() oMain.btnTablePrint.PerformClick())
             Dim sTablePdf As String = NewPdf(aBefore)
             Assert.Contains("Q53", PdfText(sTablePdf))
             aBefore = PdfFiles()
             oMain.BeginInvoke(Sub() oMain.ToolStripMenuItem2.PerformClick())
-            Dim oPrintDialog As Form = Nothing
-            Dim dtEnd As Date = Now.AddSeconds(20)
-            Do While oPrintDialog Is Nothing AndAlso Now < dtEnd
-                oPrintDialog = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Visible AndAlso f.GetType.Name = "DialogForm")
-                Threading.Thread.Sleep(200)
-            Loop
+            Dim oPrintDialog As Form = CommonDialogForm()
             oPrintDialog.Invoke(Sub() oPrintDialog.DialogResult = DialogResult.OK)
-            Assert.Contains("Rack ID PRINT-ME", PdfText(NewPdf(aBefore)))
+            Dim sGridText As String = PdfText(NewPdf(aBefore))
+            Assert.Contains("Rack ID PRINT-ME", sGridText)
+            Assert.Contains("Q43", sGridText)
         End Using
     End Sub
 

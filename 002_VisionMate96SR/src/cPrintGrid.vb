@@ -74,6 +74,8 @@ Public Class cPrintGrid
             oStringFormat.Alignment = StringAlignment.Near
             oStringFormat.LineAlignment = StringAlignment.Center
             oStringFormat.Trimming = StringTrimming.EllipsisCharacter
+            ' NoClip: Mono prints text away from its layout rectangle, so clipping to it hid every cell.
+            oStringFormat.FormatFlags = StringFormatFlags.NoClip
 
             oStringFormatComboBox = New StringFormat()
             oStringFormatComboBox.LineAlignment = StringAlignment.Center
