@@ -67,6 +67,8 @@ Public Class TableToolsTests
                              Assert.False(oMain.btnTableRows.Checked)
                              oMain.btnTableRows.PerformClick()
                              Assert.StartsWith(vbNewLine & "Row" & vbTab & "Column" & vbTab & "Code" & vbNewLine & "A" & vbTab & "01" & vbTab & "Q00" & vbNewLine & "A" & vbTab & "02" & vbTab & "Q10", oMain.txtResults1.Text)
+                             oMain.btnTableCopy.PerformClick()
+                             Assert.Equal(oMain.txtResults1.Text.Substring(0, oMain.txtResults1.Text.Length - 1), Clipboard.GetText())
                              oMain.btnTableCodesCopy.PerformClick()
                              Assert.StartsWith("Q00" & vbCr & vbLf & "Q10" & vbCr & vbLf, Clipboard.GetText())
                              oMain.txtTableSearch.Text = "q21"
