@@ -19,6 +19,8 @@ Public NotInheritable Class ProgramHost
     Private ReadOnly oWatcher As Thread
     Private blStop As Boolean
     Private ReadOnly aEarlierForms As Form()
+    ''' <summary>The main window StartAsAdmin found; Mono's open-forms list loses it when its taskbar setting changes.</summary>
+    Private oStartedMain As frmMain
 
     ''' <summary>
     ''' Starts as a new process would, with empty Config, Images and Buttons folders unless blKeepSettings.
@@ -114,6 +116,7 @@ Public NotInheritable Class ProgramHost
         LogIn("Admin", "Brimerel")
         Dim oMain As frmMain = WaitForm(Of frmMain)()
         WaitUntil(oMain, Function() oMain.lblUser.Text <> String.Empty)
+        oStartedMain = oMain
         Return oMain
     End Function
 
@@ -152,11 +155,17 @@ Public NotInheritable Class ProgramHost
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
             If OpenForms().Except(aEarlierForms).OfType(Of frmLogin).Any(Function(f) f.Visible) Then StartAsAdmin()
-            Dim oMain As frmMain = OpenForms().Except(aEarlierForms).OfType(Of frmMain).FirstOrDefault()
+            Dim oMain As frmMain = If(OpenForms().Except(aEarlierForms).OfType(Of frmMain).FirstOrDefault(), oStartedMain)
             If oMain IsNot Nothing Then oMain.Invoke(Sub() Application.Exit())
         Catch ex As Exception
         End Try
-        If Not oThread.Join(20000) Then Console.WriteLine("The program did not end: " & String.Join(",", OpenForms().Select(Function(f) f.Name & "=" & f.Visible)))
+        ' A program thread left running (Mono now and then loses the quit message) would share Mono's
+        ' window state with the next test's program thread and break it.
+        If Not oThread.Join(10000) Then
+            Console.WriteLine("The program did not end; its thread is aborted.")
+            oThread.Abort()
+            oThread.Join(5000)
+        End If
         blStop = True
         oWatcher.Join(2000)
     End Sub

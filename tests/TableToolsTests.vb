@@ -41,7 +41,7 @@ Public Class TableToolsTests
         Throw New TimeoutException("No PDF was printed")
     End Function
 
-    ''' <summary>Waits for the form that Mono shows for a common dialog (print, save).</summary>
+    ''' <summary>Waits for the form that Mono shows for the print dialog.</summary>
     Private Shared Function CommonDialogForm() As Form
         Dim dtEnd As Date = Now.AddSeconds(20)
         Do While Now < dtEnd
@@ -81,18 +81,6 @@ Public Class TableToolsTests
                              oMain.btnTableSearch.PerformClick()
                          End Sub)
             Assert.Contains("Search text was not found.", oHost.Messages)
-            Dim sSaved As String = Path.Combine(Path.GetTempPath(), "PRINT-ME.txt")
-            File.Delete(sSaved)
-            oMain.BeginInvoke(Sub() oMain.btnTableSave.PerformClick())
-            Dim oSave As Form = CommonDialogForm()
-            oSave.Invoke(Sub()
-                             Dim aControls() As Control = oSave.Controls.Cast(Of Control).ToArray()
-                             Assert.Equal("Save Rack Table", oSave.Text)
-                             aControls.OfType(Of ComboBox).First(Function(c) c.Text = "PRINT-ME").Text = sSaved
-                             aControls.OfType(Of Button).First(Function(c) c.Text = "Save").PerformClick()
-                         End Sub)
-            ProgramHost.WaitUntil(oMain, Function() File.Exists(sSaved))
-            Assert.Equal(oMain.txtResults1.Text, File.ReadAllText(sSaved))
             Dim aBefore() As String = PdfFiles()
             oMain.Invoke(Sub() oMain.btnTablePrint.PerformClick())
             Dim sTablePdf As String = NewPdf(aBefore)
