@@ -41,17 +41,6 @@ Public Class TableToolsTests
         Throw New TimeoutException("No PDF was printed")
     End Function
 
-    ''' <summary>Waits for the form that Mono shows for the print dialog.</summary>
-    Private Shared Function CommonDialogForm() As Form
-        Dim dtEnd As Date = Now.AddSeconds(20)
-        Do While Now < dtEnd
-            Dim oForm As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Visible AndAlso f.GetType.Name = "DialogForm")
-            If oForm IsNot Nothing Then Return oForm
-            Threading.Thread.Sleep(200)
-        Loop
-        Throw New TimeoutException("No dialog was shown")
-    End Function
-
     Private Shared Function PdfFiles() As String()
         Dim sFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
         Return If(Directory.Exists(sFolder), Directory.GetFiles(sFolder, "*.pdf"), New String() {})
@@ -87,7 +76,12 @@ Public Class TableToolsTests
             Assert.Contains("Q53", PdfText(sTablePdf))
             aBefore = PdfFiles()
             oMain.BeginInvoke(Sub() oMain.ToolStripMenuItem2.PerformClick())
-            Dim oPrintDialog As Form = CommonDialogForm()
+            Dim oPrintDialog As Form = Nothing
+            Dim dtEnd As Date = Now.AddSeconds(20)
+            Do While oPrintDialog Is Nothing AndAlso Now < dtEnd
+                oPrintDialog = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Visible AndAlso f.GetType.Name = "DialogForm")
+                Threading.Thread.Sleep(200)
+            Loop
             oPrintDialog.Invoke(Sub() oPrintDialog.DialogResult = DialogResult.OK)
             Dim sGridText As String = PdfText(NewPdf(aBefore))
             Assert.Contains("Rack ID PRINT-ME", sGridText)
