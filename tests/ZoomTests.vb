@@ -5,7 +5,7 @@ Public Class ZoomTests
 
     ''' <summary>
     ''' Scans a 6 x 4 rack with the given code at B03 and CSV export on, does oDuringZoom while the
-    ''' zoom pass runs, and returns B03 after it.
+    ''' zoom pass runs, checks that the status shows Data Ready again, and returns B03 after it.
     ''' </summary>
     Private Shared Function ScanWithZoom(ByVal oMain As frmMain, ByVal sB03 As String, ByVal oDuringZoom As Action) As String
         Dim aCodes(,) As String = RackCodes(6, 4, "Z")
@@ -26,6 +26,7 @@ Public Class ZoomTests
         ProgramHost.WaitUntil(oMain, Function() Not oMain.btnZoomSkip.Visible, 60000)
         ' The pass ends with the results shown again, then the exports.
         Threading.Thread.Sleep(2000)
+        Assert.True(modGlobal.oStatus.DataReady)
         Return CStr(oMain.Invoke(Function() oMain.dgRack1.Rows(1).Cells(2).Value))
     End Function
 

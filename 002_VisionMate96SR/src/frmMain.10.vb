@@ -370,6 +370,7 @@ Partial Public Class frmMain
         timZoomCode.Enabled = False
         ChangeScanIcon(False)
         ShowResults()
+        oStatus.DataReady = True
         ShowStatus("Finished")
         If Not blcancelZoomExport Then ExportRack()
     End Sub
