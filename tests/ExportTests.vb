@@ -28,6 +28,14 @@ Public Class ExportTests
             Call New OdbcCommand("DELETE FROM Tubes", oOdbc).ExecuteNonQuery()
         End Using
         Dim aCodes(,) As String = RackCodes(6, 4, "E")
+        ' The serial port is one end of a socat pseudo terminal whose other end writes into a file
+        ' (tests/run.sh runs Mono with stubs/ptyserial.c, which answers the modem-line requests).
+        Dim sPort As String = Path.Combine(sFolder, "ttyVM")
+        Dim sReceived As String = Path.Combine(sFolder, "serial.txt")
+        Dim oSocat As Process = Process.Start("socat", "-u pty,raw,echo=0,link=" & sPort & " CREATE:" & sReceived)
+        Do Until File.Exists(sPort)
+            Threading.Thread.Sleep(100)
+        Loop
         GemBox.Spreadsheet.SpreadsheetInfo.SetLicense("FREE-LIMITED-KEY")
         Using oHost As New ProgramHost
             Dim oMain As frmMain = oHost.StartAsAdmin()
@@ -55,7 +63,8 @@ Public Class ExportTests
                                  .LoginPassword = "vm"
                                  .Table = "Tubes"
                              End With
-                             For Each oItem As ToolStripMenuItem In {oMain.mnuExportCSV, oMain.mnuExportVMCSV, oMain.mnuExportXML, oMain.mnuExportXL, oMain.mnuExportODBC}
+                             oMain.pgCOM.SelectedObject.PortName = sPort
+                             For Each oItem As ToolStripMenuItem In {oMain.mnuExportCSV, oMain.mnuExportVMCSV, oMain.mnuExportXML, oMain.mnuExportXL, oMain.mnuExportCOM, oMain.mnuExportODBC}
                                  oItem.Checked = True
                              Next
                              oMain.txtRackIDFixed.Text = "EXP-1"
@@ -65,6 +74,8 @@ Public Class ExportTests
             ProgramHost.WaitUntil(oMain, Function() File.Exists(Path.Combine(sFolder, "EXP-1.xls")) AndAlso oMain.btnScan.Enabled, 60000)
             Threading.Thread.Sleep(1000)
             End Using
+            oSocat.Kill()
+            Assert.StartsWith("EXP-1" & vbCrLf & "A01,E00" & vbCrLf & "A02,E10", File.ReadAllText(sReceived))
             Assert.Contains("E53", File.ReadAllText(Path.Combine(sFolder, "csvrack.csv")))
             Assert.Contains("E53", File.ReadAllText(Path.Combine(sFolder, "EXP-1.txt")))
             Dim sXml As String = File.ReadAllText(Path.Combine(sFolder, "EXP-1.xml"))

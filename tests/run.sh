@@ -3,10 +3,12 @@
 set -uo pipefail
 cd "$(dirname "$0")/.."
 dotnet build VisionMate96SR.slnx -c Release -nologo -v q || exit 1
+mkdir -p stubs/bin && gcc -shared -fPIC -o stubs/bin/ptyserial.so stubs/ptyserial.c -ldl || exit 1
+PTYSERIAL=$PWD/stubs/bin/ptyserial.so
 RUNNER=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 cd tests/bin/Release/net48
 LOG=$(mktemp)
-MONO_IOMAP=all timeout 3000 xvfb-run -a -s "-screen 0 1280x1024x24" mono "$RUNNER" VisionMate96SR.Tests.dll -parallel none -noappdomain "$@" 2>&1 | tee "$LOG" | grep -vE "^\s+at |X11 Error|^\s+(Error|Request|Resource ID|Serial|Hwnd|Control):" 
+MONO_IOMAP=all timeout 3000 xvfb-run -a -s "-screen 0 1280x1024x24" env LD_PRELOAD="$PTYSERIAL" mono "$RUNNER" VisionMate96SR.Tests.dll -parallel none -noappdomain "$@" 2>&1 | tee "$LOG" | grep -vE "^\s+at |X11 Error|^\s+(Error|Request|Resource ID|Serial|Hwnd|Control):" 
 SUMMARY=$(grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+" "$LOG" | tail -1)
 rm -f "$LOG"
 TOTAL=$(echo "$SUMMARY" | sed -E 's/.*Total: ([0-9]+).*/\1/')
