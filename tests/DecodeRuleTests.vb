@@ -42,6 +42,8 @@ Public Class DecodeRuleTests
         Report(oCallback, 1, 0, "")
         Assert.False(oDone.WaitOne(2000))
         Assert.True(oDone.WaitOne(5000))
+        Report(oCallback, 0, 0, "LATE")
+        Assert.Equal(1, aResult.Count)
         Assert.Equal("A", aResult(0)(0, 0))
         Assert.Null(aResult(0)(1, 0))
         Assert.Null(aResult(0)(5, 3))

@@ -124,4 +124,43 @@ Public Class ExportTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ARackRecordWithoutARackIDFieldIsWrittenAndFailedFileExportsAreReported()
+        Using oOdbc As New OdbcConnection("DSN=VisionMate;UID=vm;PWD=vm")
+            oOdbc.Open()
+            Call New OdbcCommand("DELETE FROM Racks", oOdbc).ExecuteNonQuery()
+        End Using
+        GemBox.Spreadsheet.SpreadsheetInfo.SetLicense("FREE-LIMITED-KEY")
+        ' A folder that cannot be made, because its parent is a file.
+        Dim sBad As String = Path.Combine(NewFolder("vmbad"), "file")
+        File.WriteAllText(sBad, "")
+        sBad = Path.Combine(sBad, "sub")
+        Using oHost As New ProgramHost
+            Dim oMain As frmMain = oHost.StartAsAdmin()
+            Dim iMessages As Integer = oHost.Messages.Count
+            Dim oRecord As New cODBCConnection With {.ConnectionType = "DSN", .DSN = "VisionMate", .LoginName = "vm", .LoginPassword = "vm", .Table = "Racks", .RecordType = "Rack", .RackIDField = ""}
+            oRecord.RackID = "R8"
+            oRecord.RackData = Data2x2
+            oMain.Invoke(Sub() oRecord.SendRack())
+            Assert.Equal(iMessages, oHost.Messages.Count)
+            Dim oCsv As New cCSV With {.Directory = sBad}
+            Dim oVmCsv As New cVMCSV With {.Directory = sBad}
+            Dim oXL As New cXL With {.Directory = sBad}
+            oCsv.RackID = "R8"
+            oVmCsv.RackID = "R8"
+            oXL.RackID = "R8"
+            oCsv.RackData = Data2x2
+            oVmCsv.RackData = Data2x2
+            oXL.RackData = Data2x2
+            oMain.Invoke(Sub() oCsv.SendRack())
+            oMain.Invoke(Sub() oVmCsv.SendRack())
+            oMain.Invoke(Sub() oXL.SendRack())
+            Assert.Equal(iMessages + 3, oHost.Messages.Count)
+        End Using
+        Using oOdbc As New OdbcConnection("DSN=VisionMate;UID=vm;PWD=vm")
+            oOdbc.Open()
+            Assert.Equal(1, Convert.ToInt32(New OdbcCommand("SELECT COUNT(*) FROM Racks WHERE A1 = 'A1' AND B2 = 'B2'", oOdbc).ExecuteScalar()))
+        End Using
+    End Sub
+
 End Class

@@ -13,6 +13,8 @@ Public Class LoginTests
                              Assert.True(oMain.MenuStrip1.Visible)
                              oMain.mnuShowUsers.PerformClick()
                              Assert.Equal("Admin", oMain.ListView1.Items(0).SubItems(2).Text)
+                             oMain.mnuUsers.Show(oMain.ListView1, Point.Empty)
+                             oMain.mnuUsers.Close()
                              oMain.btnAddAsNew.PerformClick()
                              oMain.txtFirstName.Text = "Ann"
                              oMain.txtLastName.Text = "Lab"
@@ -22,6 +24,9 @@ Public Class LoginTests
                              oMain.btnSave.PerformClick()
                          End Sub)
             Assert.Contains("User Name cannot be empty", oHost.Messages)
+            Dim oSaved As New cUserXML
+            Assert.True(oSaved.ReadUsers())
+            Assert.Equal({"Admin", "ann"}, oSaved.UserNames)
             oMain.BeginInvoke(Sub() oMain.btnLogOut.PerformClick())
             Assert.NotNull(oHost.LogIn("ann", "wrong"))
             Assert.Contains(oHost.Messages, Function(s) s.Contains("not correct"))

@@ -51,6 +51,20 @@ Public Class ScanAreaTests
             Using oImage As Image = Image.FromFile(sImage)
                 Assert.InRange(oImage.Width, fWidth * 300 - 2, fWidth * 300 + 2)
             End Using
+            ' A moved area that is discarded leaves the saved one in use.
+            oMain.BeginInvoke(Sub() oMain.mnuSetScanArea.PerformClick())
+            oArea = oHost.WaitForm(Of frmSetScanArea)()
+            oArea.Invoke(Sub() oArea.mnuSystemReScan.PerformClick())
+            ProgramHost.WaitUntil(oArea, Function() oArea.picFullScan.Image IsNot Nothing, 60000)
+            oArea.Invoke(Sub()
+                             Dim rSaved As RectangleF = CType(ProgramHost.GetField(oArea, "DragRect"), RectangleF)
+                             Dim ptCentre As New PointF(rSaved.X + rSaved.Width / 2, rSaved.Y + rSaved.Height / 2)
+                             Drag(oArea.picFullScan, ptCentre, New PointF(ptCentre.X + 40, ptCentre.Y))
+                             oArea.mnuSystemClose.PerformClick()
+                         End Sub)
+            ProgramHost.WaitUntil(oMain, Function() Not oArea.Visible)
+            Assert.Equal(CSng(Math.Round(0.87 + 30 * 4.5 / fW, 2)), modGlobal.oRackSettings.R1Left)
+            Assert.Contains("<Setting Name=""R1Width"">" & fWidth.ToString(Globalization.CultureInfo.InvariantCulture) & "</Setting>", File.ReadAllText(modGlobal.sConfigFolder & "\RackSettings96 (12 x 8).xml"))
         End Using
     End Sub
 

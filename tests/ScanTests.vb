@@ -91,4 +91,39 @@ Public Class ScanTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AScanThatDoesNotStartOffersScanningAgain()
+        Using oHost As New ProgramHost
+            Dim oMain As frmMain = oHost.StartAsAdmin()
+            Dim iMessages As Integer = oHost.Messages.Count
+            Environment.SetEnvironmentVariable("VM_SCANNER_BED", MakeBed(RackCodes(6, 4, "N"), Rack96Area))
+            oMain.Invoke(Sub()
+                             ' A scanner name stored earlier that no attached scanner has.
+                             modGlobal.oScanner.ScannerName = "Old Scanner"
+                             ProgramHost.Invoke(oMain, "LoadDeviceNames")
+                             ProgramHost.SetField(oMain, "blNoScanner", False)
+                             oMain.btnScan.Enabled = True
+                             oMain.mnuSystemScan.Enabled = True
+                         End Sub)
+            Assert.Equal(iMessages, oHost.Messages.Count)
+            Environment.SetEnvironmentVariable("VM_SCANNER_BED", "none.png")
+            oMain.Invoke(Sub() oMain.btnScan.PerformClick())
+            Assert.Equal(iMessages + 1, oHost.Messages.Count)
+            Directory.CreateDirectory(modGlobal.sImagesFolder.Replace("\", "/") & "/busy")
+            ProgramHost.SetField(oMain, "sImageName", "busy")
+            oMain.Invoke(Sub()
+                             Assert.True(oMain.btnScan.Enabled AndAlso oMain.mnuSystemScan.Enabled)
+                             oMain.btnScan.PerformClick()
+                             Assert.True(oMain.btnScan.Enabled AndAlso oMain.mnuSystemScan.Enabled)
+                             oMain.mnuRackIDBefore.PerformClick()
+                         End Sub)
+            Assert.Contains(oHost.Messages, Function(m) m.StartsWith("The previous scan image could not be removed"))
+            oMain.BeginInvoke(Sub() oMain.mnuSystemScan.PerformClick())
+            Dim oAsk As frmRackID = oHost.WaitForm(Of frmRackID)()
+            oAsk.Invoke(Sub() oAsk.btnCancel.PerformClick())
+            ProgramHost.WaitUntil(oMain, Function() Not oAsk.Visible)
+            Assert.True(CBool(oMain.Invoke(Function() oMain.btnScan.Enabled)))
+        End Using
+    End Sub
+
 End Class

@@ -90,6 +90,17 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub MainSettingsKeepTheDefaultDevice()
+        Directory.CreateDirectory(modGlobal.sConfigFolder)
+        Dim oSaved As New cMainSettings With {.sDefaultDevice = "Flatbed 2"}
+        Assert.True(oSaved.SaveAppSettings())
+        Dim oLoaded As New cMainSettings
+        Assert.True(oLoaded.LoadAppSettings())
+        Assert.Equal("Flatbed 2", oLoaded.sDefaultDevice)
+        IO.File.Delete(modGlobal.sConfigFolder & "\MainSettings.config")
+    End Sub
+
+    <Fact>
     Public Sub CustomRacksAreAddedFoundAndRemoved()
         Dim oRacks As New cCustomRack
         Assert.True(oRacks.AddCustomRack("Tiny", 2, 3))

@@ -57,7 +57,7 @@ Public Class TableToolsTests
                              oMain.btnTableRows.PerformClick()
                              Assert.StartsWith(vbNewLine & "Row" & vbTab & "Column" & vbTab & "Code" & vbNewLine & "A" & vbTab & "01" & vbTab & "Q00" & vbNewLine & "A" & vbTab & "02" & vbTab & "Q10", oMain.txtResults1.Text)
                              oMain.btnTableCopy.PerformClick()
-                             Assert.Equal(oMain.txtResults1.Text.Substring(0, oMain.txtResults1.Text.Length - 1), Clipboard.GetText())
+                             Assert.Equal(oMain.txtResults1.Text, Clipboard.GetText())
                              oMain.btnTableCodesCopy.PerformClick()
                              Assert.StartsWith("Q00" & vbCr & vbLf & "Q10" & vbCr & vbLf, Clipboard.GetText())
                              oMain.txtTableSearch.Text = "q21"
@@ -75,6 +75,7 @@ Public Class TableToolsTests
             Dim sTablePdf As String = NewPdf(aBefore)
             Assert.Contains("Q53", PdfText(sTablePdf))
             aBefore = PdfFiles()
+            oMain.Invoke(Sub() oMain.dgRack1.Rows(0).Cells(1).Value = Nothing)
             oMain.BeginInvoke(Sub() oMain.ToolStripMenuItem2.PerformClick())
             Dim oPrintDialog As Form = Nothing
             Dim dtEnd As Date = Now.AddSeconds(20)

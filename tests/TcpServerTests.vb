@@ -45,6 +45,7 @@ Public Class TcpServerTests
                 Assert.Equal("OKC0406", Ask(oStream, "C"))
                 Assert.Equal("", Ask(oStream, "P04x6"))
                 Assert.Equal("OKC0406", Ask(oStream, "C"))
+                Assert.Equal("OKC0406OKA24", Ask(oStream, "C" & vbCr & "A"))
                 Assert.Equal("OKA24", Ask(oStream, "A"))
                 Assert.Equal("OKI", Ask(oStream, "Irack-9"))
                 Assert.Equal("OKBrack-9", Ask(oStream, "B"))
@@ -58,6 +59,11 @@ Public Class TcpServerTests
                 Dim sData As String = Ask(oStream, "D")
                 Assert.StartsWith("OKD", sData)
                 Assert.Contains("T53", sData)
+                ' A second client takes over: it is answered and the first one's connection is closed.
+                Using oSecond As New TcpClient("127.0.0.1", Port)
+                    Assert.Equal("OKC0406", Ask(oSecond.GetStream(), "C"))
+                    Assert.True(oClient.Client.Poll(5000000, SelectMode.SelectRead) AndAlso oClient.Client.Available = 0)
+                End Using
             End Using
             Dim sLog As String = CStr(oMain.Invoke(Function() oMain.txtTCPLog.Text))
             Assert.Contains("Server Started", sLog)

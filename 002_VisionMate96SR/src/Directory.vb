@@ -111,7 +111,7 @@ Public Class cRackSettings
     Private iR1Height As Single = 4.25
     Private sScannerName As String = String.Empty
 
-    <System.ComponentModel.DefaultValue("True"), _
+    <System.ComponentModel.DefaultValue(0.87F), _
      System.ComponentModel.Category("Rack 1"), _
      System.ComponentModel.DisplayName("Left position"), _
      System.ComponentModel.Description("Rack 1: The position of the left side of the rack")> Public Property R1Left() As Single
@@ -123,7 +123,7 @@ Public Class cRackSettings
             iR1Left = value
         End Set
     End Property
-    <System.ComponentModel.DefaultValue("True"), _
+    <System.ComponentModel.DefaultValue(1.29F), _
       System.ComponentModel.Category("Rack 1"), _
       System.ComponentModel.DisplayName("Top position"), _
       System.ComponentModel.Description("Rack 1: The position of the Top of the rack")> Public Property R1Top() As Single
@@ -135,7 +135,7 @@ Public Class cRackSettings
         End Set
     End Property
 
-    <System.ComponentModel.DefaultValue("True"), _
+    <System.ComponentModel.DefaultValue(2.84F), _
      System.ComponentModel.Category("Rack 1"), _
      System.ComponentModel.DisplayName("Width"), _
      System.ComponentModel.Description("Rack 1: The Width of the rack")> Public Property R1Width() As Single
@@ -148,7 +148,7 @@ Public Class cRackSettings
     End Property
 
 
-    <System.ComponentModel.DefaultValue("True"), _
+    <System.ComponentModel.DefaultValue(4.25F), _
       System.ComponentModel.Category("Rack 1"), _
       System.ComponentModel.DisplayName("Height"), _
       System.ComponentModel.Description("Rack 1: The Height of the rack")> Public Property R1Height() As Single

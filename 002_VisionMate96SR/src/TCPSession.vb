@@ -46,7 +46,11 @@ Public Class TCPSession
                 'create a new connection with a client and start processing requests and replies
                 Try
                     'this is a blocking call and the thread will hang until a connection is accepted
-                    clientSocket = serverSocket.Accept()
+                    Dim oNewClient As Socket = serverSocket.Accept()
+                    ' The client before is let go first: its receive loop ends and closes its socket.
+                    StopReceive = True
+                    If ClientThread IsNot Nothing Then ClientThread.Join()
+                    clientSocket = oNewClient
                     'split the remote and local endpoints to store the information of the various end playes
                     Dim remoteEndpoint As IPEndPoint = DirectCast(clientSocket.RemoteEndPoint, IPEndPoint)
                     Dim localEndpoint As IPEndPoint = DirectCast(serverSocket.LocalEndPoint, IPEndPoint)
@@ -104,18 +108,18 @@ Public Class TCPSession
                             sBuffered = sBuffered.Trim(Char.ConvertFromUtf32(0))
                             sTotalBufferedData = sTotalBufferedData & sBuffered
 
-                            ' A command is dispatched once a carriage return appears anywhere in
-                            ' the accumulated text. Everything buffered so far is trimmed and
-                            ' passed as one command, then the buffer is cleared.
-                            If (InStr(sTotalBufferedData, Chr(13))) Then
+                            ' Each command ends in a carriage return. Every complete command
+                            ' is trimmed and passed on in turn; the text after the last one
+                            ' stays buffered for the next read.
+                            Do While (InStr(sTotalBufferedData, Chr(13)))
                                 Dim oprocess As New ProcessCommandDelegate(AddressOf ProcessCommand)
                                 ' Invoke runs synchronously on this socket thread, so every Got
                                 ' event handler runs here and not on the UI thread. Windows Forms
                                 ' handlers must marshal to the form themselves.
-                                oprocess.Invoke(sTotalBufferedData.Trim)
+                                oprocess.Invoke(sTotalBufferedData.Substring(0, InStr(sTotalBufferedData, Chr(13)) - 1).Trim)
                                 oprocess = Nothing
-                                sTotalBufferedData = String.Empty
-                            End If
+                                sTotalBufferedData = sTotalBufferedData.Substring(InStr(sTotalBufferedData, Chr(13)))
+                            Loop
                         End If
                     Else
                         ' Poll reports readable with no bytes available once the host has closed
@@ -125,6 +129,7 @@ Public Class TCPSession
                     End If
                 End If
             End While
+            clientSocket.Close()
 
         Catch ex As Exception
 

@@ -309,6 +309,7 @@ Public Class cCSV
     Public Sub SendRack()
         Dim sDataLine As String
         Dim blPrefix As Boolean
+        Dim sfile2 As System.IO.StreamWriter = Nothing
         Try
             Dim diInfo As New System.IO.DirectoryInfo(sDirectory)
             If diInfo.Exists = False Then diInfo.Create()
@@ -383,7 +384,7 @@ Public Class cCSV
                 blPrefix = True
             End If
             ' create the file object
-            Dim sfile2 As New System.IO.StreamWriter(sSaveLocation)
+            sfile2 = New System.IO.StreamWriter(sSaveLocation)
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
             ' if required, save the rack name to the top of the data file
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -508,9 +509,11 @@ Public Class cCSV
             GC.Collect()
             GC.Collect()
         Catch ex As Exception
-            ' Failures after the file is opened are only traced, so the user sees no message.
+            ' The file is let go and the user is told that the export failed.
+            If sfile2 IsNot Nothing Then sfile2.Close()
             Trace.TraceError(System.Reflection.MethodBase.GetCurrentMethod.Name & Now.ToString & _
                              " Error is: " & ex.ToString)
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 

@@ -247,8 +247,8 @@ Public Class cCallback
     Private Sub timTimeOut_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles timTimeOut.Elapsed
         Try
             timTimeOut.Enabled = False
-            ' blFinished stays False here. The next SetBackgroundContrast therefore commits even
-            ' into a filled cell, raises Finished a second time, and only then sets blFinished.
+            ' The scan ends here: codes the decoder reports after the timeout are ignored.
+            blFinished = True
             blTimedOut = True
 
             ' Unread cells are still Nothing in aCodes and 0 in aContrast and aDensity.
@@ -271,7 +271,7 @@ Public Class cCallback
     Public Sub SetBackgroundContrast(ByVal dContrast As Double) Implements SteribarDecoder.ISteribarDecoderCallback3.SetBackgroundContrast
         Try
             ' A cell already holding a code, including one marked by SetNunc48, is skipped so a
-            ' repeat read is not counted twice. After the timeout this guard is bypassed.
+            ' repeat read is not counted twice.
             If Not blFinished AndAlso (aCodes(iPosCol, iPosRow) Is Nothing Or blTimedOut = True) Then
                 ' An empty code leaves the cell Nothing and does not count toward ExpectedTubes.
                 If sCode <> "" Then

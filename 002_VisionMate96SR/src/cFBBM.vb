@@ -111,11 +111,8 @@ Public Class cFBBM
             regk_buttons.SetValue("ModelName", "AVA6 Plus")
             regk_buttons.Close()
             regk_buttons = Nothing
-            ' write the ini files
-            WriteIniFiles()
-            ' The result of WriteIniFiles is ignored, so True only means the registry values were
-            ' written.
-            blSuccess = True
+            ' write the ini files; True only when they were written too
+            blSuccess = WriteIniFiles()
         Catch ex As Exception
             Trace.TraceError(System.Reflection.MethodBase.GetCurrentMethod.ToString & _
                                " Error is: " & ex.Message)

@@ -180,7 +180,7 @@ Public Class cLocationSettings
             writer = New System.IO.StreamWriter(sConfigFolder & "\RackLocations.config", False)
             'Serialize the object to file
             myXmlSerializer.Serialize(writer, Me)
-
+            SaveAppSettings = True
 
         Catch ex As Exception
             System.Diagnostics.Trace.TraceError(System.Reflection.MethodBase.GetCurrentMethod.ToString + " Error is: " + ex.Message)
@@ -325,9 +325,10 @@ Public Class cMainSettings
             writer = New System.IO.StreamWriter(sConfigFolder & "\MainSettings.config", False)
             'Serialize the object to file
             myXmlSerializer.Serialize(writer, Me)
-
+            SaveAppSettings = True
 
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(System.Reflection.MethodBase.GetCurrentMethod.ToString + " Error is: " + ex.Message)
             If Not (writer Is Nothing) Then writer.Close()
         Finally
             If Not (writer Is Nothing) Then writer.Close()
@@ -389,6 +390,7 @@ Public Class cMainSettings
                     Me.iExpectedTubes1 = .iExpectedTubes1
                     Me.iExpectedTubes2 = .iExpectedTubes2
                     Me.iExpectedTubes3 = .iExpectedTubes3
+                    Me.sDefaultDevice = .sDefaultDevice
 
                     Me.blShowImageControl = .blShowImageControl
                     Me.blEnableButtons = .blEnableButtons

@@ -327,6 +327,7 @@ Public Class cODBCConnection
             If regKey IsNot Nothing Then
                 ' Under ODBCINST.INI each subkey name is an installed driver name.
                 sAvailableDrivers = regKey.GetSubKeyNames
+                regKey.Close()
                 regKey = Nothing
                 GC.Collect()
             End If
@@ -342,6 +343,7 @@ Public Class cODBCConnection
                 ' Only the machine-wide data sources are read here, so DSNs set up for a single
                 ' user are not offered.
                 sAvailableDSNs = regKey.GetValueNames
+                regKey.Close()
                 regKey = Nothing
                 GC.Collect()
             End If
@@ -549,8 +551,8 @@ Public Class cODBCConnection
                         sBuildMiddle = sBuildMiddle & "'" & SqlText(sUserColumn2Value) & "',"
                     End If
 
-                    'Write the rack ID to the database if the rack ID is filled in
-                    If sRackID <> "" Then
+                    'Write the rack ID to the database if the rack ID and its field name are filled in
+                    If sRackID <> "" AndAlso sRackIDField <> "" Then
                         sBuildStart = sBuildStart & sRackIDField & ","
                         sBuildMiddle = sBuildMiddle & "'" & SqlText(sRackID) & "',"
                     End If

@@ -169,8 +169,9 @@ Public Class cPrintGrid
                 ' Create a reference to the current row
                 oRow = Me.oDG.Rows(nRowPos)
 
-                ' Check whether we've filled the whole page height
-                If height + RowHeight >= e.MarginBounds.Height + e.MarginBounds.Top Then
+                ' Check whether the next row, drawn one row below height, would reach past the
+                ' bottom margin
+                If height + RowHeight * 2 >= e.MarginBounds.Height + e.MarginBounds.Top Then
 
                     ' Draw the Footer
                     Me.DrawFooter(e, RowsPerPage)
@@ -230,10 +231,8 @@ Public Class cPrintGrid
 
                         For i = 0 To Me.oDG.Columns.Count - 1
                             oCell = oRow.Cells(i)
-                            ' Every cell in a labelled row needs a non-null Value. A null
-                            ' stops the page, and with HasMorePages left False no more pages
-                            ' follow.
-                            e.Graphics.DrawString(oCell.Value.ToString(), oCell.InheritedStyle.Font, New SolidBrush(oCell.InheritedStyle.ForeColor), New RectangleF(ColLocations(i + 1), height, ColWidths(i + 1), RowHeight), oStringFormat)
+                            ' An empty cell prints as blank.
+                            e.Graphics.DrawString(Convert.ToString(oCell.Value), oCell.InheritedStyle.Font, New SolidBrush(oCell.InheritedStyle.ForeColor), New RectangleF(ColLocations(i + 1), height, ColWidths(i + 1), RowHeight), oStringFormat)
                             e.Graphics.DrawRectangle(Pens.Black, New Rectangle(ColLocations(i + 1), height, ColWidths(i + 1), RowHeight))
 
                         Next

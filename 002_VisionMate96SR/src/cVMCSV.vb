@@ -120,7 +120,7 @@ Public Class cVMCSV
 
 
     Public Sub SendRack()
-
+        Dim sw As StreamWriter = Nothing
         Try
             Dim sFullFilename As String
             Dim sDataline As String
@@ -163,7 +163,7 @@ Public Class cVMCSV
             End Try
 
             sFullFilename = sFullFilename.Replace("/", String.Empty)
-            Dim sw As New StreamWriter(sFullFilename)
+            sw = New StreamWriter(sFullFilename)
 
 
             sDataline = String.Empty
@@ -249,8 +249,10 @@ Public Class cVMCSV
             GC.Collect()
             GC.Collect()
         Catch ex As Exception
-            ' Failures past the delete step are traced only, with no message to the user.
+            ' The file is let go and the user is told that the export failed.
+            If sw IsNot Nothing Then sw.Close()
             Trace.TraceError(System.Reflection.MethodBase.GetCurrentMethod.Name & Now.ToString & " Error is: " & ex.ToString)
+            MessageBox.Show(ex.Message)
         End Try
 
     End Sub

@@ -723,6 +723,7 @@ Public Class cXL
 
         Catch exError As Exception
             System.Diagnostics.Trace.TraceError(System.Reflection.MethodBase.GetCurrentMethod.Name & Now.ToString() & " Error is: " & exError.ToString)
+            MessageBox.Show("Could not save to Excel file: " & exError.Message, "Excel Export", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
         If Not (xlSpreadSheet Is Nothing) Then
             xlSpreadSheet = Nothing

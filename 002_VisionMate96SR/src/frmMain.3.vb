@@ -360,6 +360,7 @@ Partial Public Class frmMain
                 ' The login dialog is modal. Cancelling it exits the application through
                 ' LoginCancelled.
                 oLF.ShowDialog()
+                oLF.Dispose()
             End If
         Catch ex As Exception
             Trace.TraceError(System.Reflection.MethodInfo.GetCurrentMethod.ToString & " Error is: " & ex.Message)

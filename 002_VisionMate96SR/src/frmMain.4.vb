@@ -254,9 +254,12 @@ Partial Public Class frmMain
                 mnuSystemScan.Enabled = False
             End If
 
-            ' A True result stops the scan before the GUI is reset or the scanner is opened.
+            ' A True result stops the scan before the GUI is reset or the scanner is opened, and
+            ' scanning is offered again.
             Dim blAbort As Boolean = DeleteFiles(sImageName)
             If blAbort Then
+                btnScan.Enabled = True
+                mnuSystemScan.Enabled = True
                 Exit Sub
             End If
 
@@ -265,11 +268,14 @@ Partial Public Class frmMain
             blSkipZoom = False
             ResetGUI()
 
-            ' An open failure is shown to the user and ends the scan with nothing acquired.
+            ' An open failure is shown to the user and ends the scan with nothing acquired; the
+            ' scan can then be tried again.
             Try
                 device.Open()
             Catch ex As Exception
                 MessageBox.Show(ex.Message)
+                btnScan.Enabled = True
+                mnuSystemScan.Enabled = True
                 Exit Sub
             End Try
 
@@ -369,6 +375,12 @@ Partial Public Class frmMain
             device.Acquire()
         Catch ex As Exception
             Trace.TraceError(Reflection.MethodBase.GetCurrentMethod().ToString & " Error is: " & ex.Message)
+            ' The scan did not start: the scanner is let go and scanning is offered again.
+            oStatus.isScanning = False
+            oStatus.StringStatus = "Error"
+            btnScan.Enabled = True
+            mnuSystemScan.Enabled = True
+            If device IsNot Nothing Then device.Close()
         End Try
     End Sub
 

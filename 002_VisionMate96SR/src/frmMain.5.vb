@@ -144,7 +144,7 @@ Partial Public Class frmMain
             Trace.TraceInformation(Now.ToLongTimeString & " Decoder Enabled")
 
         Catch ex As Exception
-
+            Trace.TraceError(MethodBase.GetCurrentMethod.ToString & " Error is: " & ex.Message)
         End Try
     End Sub
 
@@ -616,12 +616,15 @@ Partial Public Class frmMain
 
     Private Sub mnuSystemScan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSystemScan.Click
         Try
-            ' The scan button is disabled before the rack ID is requested.
+            ' The scan button is disabled before the rack ID is requested, and enabled again when
+            ' no scan starts.
             btnScan.Enabled = False
             ' get the ID and start the scan
             Dim bGotRackID = GetRackID()
             If bGotRackID Then
                 Scan()
+            Else
+                btnScan.Enabled = True
             End If
         Catch ex As Exception
             Trace.TraceError(MethodBase.GetCurrentMethod.ToString & " Error is: " & ex.Message)

@@ -887,6 +887,8 @@ Partial Public Class frmMain
             ' Draw that portion of the text
             e.Graphics.DrawString(prText, drawFont, _
                Brushes.Black, drawBoxLimits, stringFormat)
+            drawFont.Dispose()
+            stringFormat.Dispose()
 
             If intPos < sPrint.Length Then ' characters printed.
                 ' Set the starting point for the next page

@@ -144,6 +144,8 @@ Partial Public Class frmMain
             Catch ex As Exception
                 Trace.TraceError(MethodBase.GetCurrentMethod.ToString & " Error is: " & ex.Message)
             End Try
+            ' A stored name that matches no attached scanner falls back to the default one.
+            If device Is Nothing Then device = Acquisition1.Devices.GetDevice(sDefaultScanner)
             Try
                 device.Open()
             Catch ex As Exception
@@ -189,11 +191,20 @@ Partial Public Class frmMain
             fSetScanArea.iRows = Convert.ToInt32(numRows1.Value)
             fSetScanArea.iCols = Convert.ToInt32(numCols1.Value)
             fSetScanArea.sRackType = cboRackSize1.Text
+            Dim rKept As RectangleF = GetImageSize()
             dr = fSetScanArea.ShowDialog()
             If dr = DialogResult.Yes Then
                 SaveProperties(oRackSettings, "RackSettings" & cboRackSize1.Text)
                 GetProperties(oRackSettings, "RackSettings" & cboRackSize1.Text)
                 blNeedToUnLoad = True
+            Else
+                ' Discarded: the area dragged in the dialog is put back as it was.
+                With oRackSettings
+                    .R1Left = rKept.Left
+                    .R1Top = rKept.Top
+                    .R1Width = rKept.Width
+                    .R1Height = rKept.Height
+                End With
             End If
             fSetScanArea.Close()
             blSettingScanArea = False
@@ -506,9 +517,9 @@ Partial Public Class frmMain
                     ElseIf sRemoteMessage.StartsWith("Visible") Then
                         sReceived = sRemoteMessage.Replace("Visible", String.Empty)
                         If sReceived = "True" Then
-                            Me.WindowState = FormWindowState.Minimized
-                        Else
                             Me.WindowState = FormWindowState.Maximized
+                        Else
+                            Me.WindowState = FormWindowState.Minimized
                         End If
                     End If
                     'Now, Possibly do something with what was received
@@ -540,6 +551,7 @@ Partial Public Class frmMain
             Else
                 If Not server Is Nothing Then
                     server.pDisconnecting = True
+                    RemoveHandler server.LibCalled, AddressOf ReceiveLibCall
                 End If
                 'Shut down
                 timRemotingServer.Enabled = False

@@ -200,7 +200,8 @@ Partial Public Class frmMain
     <System.Security.Permissions.PermissionSetAttribute(System.Security.Permissions.SecurityAction.Demand, Name:="FullTrust")> _
     Private Sub EnableButtons(ByVal EnableButtons As Boolean)
         Try
-            Dim oFSW As New System.IO.FileSystemWatcher
+            ' One watcher serves every call, so disabling stops the one that was enabled.
+            Static oFSW As New System.IO.FileSystemWatcher
             Dim dirInfo As System.IO.DirectoryInfo
             If EnableButtons Then
                 dirInfo = New DirectoryInfo(sButtonsFolder)
@@ -214,6 +215,7 @@ Partial Public Class frmMain
                 oFSW.NotifyFilter = (System.IO.NotifyFilters.FileName Or System.IO.NotifyFilters.DirectoryName Or System.IO.NotifyFilters.LastWrite Or System.IO.NotifyFilters.LastAccess)
                 oFSW.Filter = "*.bmp"
 
+                RemoveHandler oFSW.Created, AddressOf OnButtonPressed
                 AddHandler oFSW.Created, AddressOf OnButtonPressed
 
                 oFSW.EnableRaisingEvents = True
@@ -382,7 +384,7 @@ Partial Public Class frmMain
             Dim oUsers As New cUserXML
 
             Dim idx As Integer
-            idx = ListView1.Items.Count
+            idx = ListView1.Items.Count - 1
             Dim firsts(idx) As String
             Dim lasts(idx) As String
             Dim usernames(idx) As String
@@ -525,6 +527,8 @@ Partial Public Class frmMain
 
     Private Sub mnuUsers_Opening(ByVal sender As Object, ByVal e As CancelEventArgs) Handles mnuUsers.Opening
         Dim res As DialogResult
+        ' No user is selected, or the selected one was removed already.
+        If lvSelected Is Nothing OrElse lvSelected.ListView Is Nothing Then Return
         res = MessageBox.Show("Remove user " & lvSelected.SubItems(0).Text & " " & lvSelected.SubItems(1).Text,
         "Remove User", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
         If res = DialogResult.Yes Then
@@ -573,6 +577,7 @@ Partial Public Class frmMain
 
                 HideTabs(MenuStrip1.Visible)
                 fLogin.ShowDialog()
+                fLogin.Dispose()
 
             End If
         Catch ex As Exception
@@ -612,7 +617,7 @@ Partial Public Class frmMain
 
     Private Sub btnTableCopy_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnTableCopy.Click
         Try
-            txtResults1.Select(0, txtResults1.Text.Length - 1)
+            txtResults1.Select(0, txtResults1.Text.Length)
             Clipboard.SetText(txtResults1.SelectedText)
         Catch ex As Exception
 

@@ -36,9 +36,9 @@ Private Sub btnTableCodesCopy_Click (  ByVal sender As System.Object,   ByVal e 
         ' 10) this copies indexes 4, 6, 8 and 10.
         For i = 4 To sTable.Length - 1 Step 2
             ' Keeps the field up to and including the carriage return and the one character after
-            ' it. With no carriage return IndexOf gives -1, so only the first character is kept. A
+            ' it. The last field has no carriage return after the trim and is kept whole. A
             ' carriage return as the last character makes the length run past the end and throws.
-            sLine = sTable ( i ).Substring ( 0, sTable ( i ).IndexOf ( ControlChars.Cr ) + 2 )
+            sLine = sTable ( i ).Substring ( 0, If ( sTable ( i ).IndexOf ( ControlChars.Cr ) < 0, sTable ( i ).Length, sTable ( i ).IndexOf ( ControlChars.Cr ) + 2 ) )
             sResults &= sLine
         Next
         ' SetText throws on an empty string. With fewer than five fields this lands in the catch

@@ -226,7 +226,7 @@ Partial Public Class frmSetScanArea
         Catch ex As Exception
             Trace.TraceError(System.Reflection.MethodInfo.GetCurrentMethod().ToString & " Error is: " & ex.Message)
         End Try
-        Me.DialogResult = Windows.Forms.DialogResult.Yes
+        Me.DialogResult = Windows.Forms.DialogResult.No
     End Sub
 
     Private Sub mnuSystemReScan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSystemReScan.Click

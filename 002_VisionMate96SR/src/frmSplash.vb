@@ -60,7 +60,7 @@ Public Class frmSplash
                 End If
             End With
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError(System.Reflection.MethodBase.GetCurrentMethod.ToString & " Error is: " & ex.ToString)
         End Try
 
         Try
