@@ -126,4 +126,36 @@ Public Class TableToolsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub PrintedRowsStayAboveTheFooterOfAFullPage()
+        Dim oForm As New Form, dg As New DataGridView
+        oForm.Controls.Add(dg)
+        dg.DefaultCellStyle.Font = New Font(FontFamily.GenericSansSerif, 9)
+        For c As Integer = 1 To 6
+            dg.Columns.Add("c" & c, c.ToString())
+            dg.Columns(c - 1).DefaultCellStyle = dg.DefaultCellStyle.Clone()
+        Next
+        ' A custom rack of 26 rows, the most there can be, fills more than a landscape page.
+        For r As Integer = 0 To 25
+            dg.Rows.Add("T1", "T2", "T3", "T4", "T5", "T6")
+            dg.Rows(r).HeaderCell.Value = Chr(65 + r).ToString()
+            dg.Rows(r).HeaderCell.Style.Font = dg.DefaultCellStyle.Font
+        Next
+        Dim oDocument As Printing.PrintDocument = CType(ProgramHost.GetField(New cPrintGrid With {.Dg = dg}, "_PrintDocument1"), Printing.PrintDocument)
+        Dim oPreview As New Printing.PreviewPrintController
+        Dim iBottom As Integer
+        AddHandler oDocument.PrintPage, Sub(sender As Object, e As Printing.PrintPageEventArgs) iBottom = e.MarginBounds.Bottom
+        oDocument.PrintController = oPreview
+        oDocument.DefaultPageSettings.Landscape = True
+        oDocument.Print()
+        Dim oPage As Bitmap = CType(oPreview.GetPreviewPageInfo()(0).Image, Bitmap)
+        ' Between the bottom margin and the footer text, 7 units lower, nothing is drawn.
+        For y As Integer = iBottom + 1 To iBottom + 5
+            For x As Integer = 0 To oPage.Width - 1
+                Assert.False(oPage.GetPixel(x, y).A > 0 AndAlso oPage.GetPixel(x, y).GetBrightness() < 0.5, "Drawn at " & x & "," & y)
+            Next
+        Next
+        oForm.Dispose()
+    End Sub
+
 End Class
