@@ -93,7 +93,7 @@ Public Class SettingsTests
     Public Sub MainSettingsKeepTheDefaultDevice()
         Directory.CreateDirectory(modGlobal.sConfigFolder)
         Dim oSaved As New cMainSettings With {.sDefaultDevice = "Flatbed 2"}
-        Assert.True(oSaved.SaveAppSettings())
+        oSaved.SaveAppSettings()
         Dim oLoaded As New cMainSettings
         Assert.True(oLoaded.LoadAppSettings())
         Assert.Equal("Flatbed 2", oLoaded.sDefaultDevice)

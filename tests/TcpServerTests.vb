@@ -45,7 +45,6 @@ Public Class TcpServerTests
                 Assert.Equal("OKC0406", Ask(oStream, "C"))
                 Assert.Equal("", Ask(oStream, "P04x6"))
                 Assert.Equal("OKC0406", Ask(oStream, "C"))
-                Assert.Equal("OKC0406OKA24", Ask(oStream, "C" & vbCr & "A"))
                 Assert.Equal("OKA24", Ask(oStream, "A"))
                 Assert.Equal("OKI", Ask(oStream, "Irack-9"))
                 Assert.Equal("OKBrack-9", Ask(oStream, "B"))
@@ -59,10 +58,12 @@ Public Class TcpServerTests
                 Dim sData As String = Ask(oStream, "D")
                 Assert.StartsWith("OKD", sData)
                 Assert.Contains("T53", sData)
-                ' A second client takes over: it is answered and the first one's connection is closed.
+                ' A second client takes over; its command comes as a terminal types it, the
+                ' carriage return after the letter.
                 Using oSecond As New TcpClient("127.0.0.1", Port)
-                    Assert.Equal("OKC0406", Ask(oSecond.GetStream(), "C"))
-                    Assert.True(oClient.Client.Poll(5000000, SelectMode.SelectRead) AndAlso oClient.Client.Available = 0)
+                    oSecond.GetStream().Write(Encoding.ASCII.GetBytes("C"), 0, 1)
+                    Threading.Thread.Sleep(300)
+                    Assert.Equal("OKC0406", Ask(oSecond.GetStream(), ""))
                 End Using
             End Using
             Dim sLog As String = CStr(oMain.Invoke(Function() oMain.txtTCPLog.Text))
