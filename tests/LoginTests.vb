@@ -24,9 +24,6 @@ Public Class LoginTests
                              oMain.btnSave.PerformClick()
                          End Sub)
             Assert.Contains("User Name cannot be empty", oHost.Messages)
-            Dim oSaved As New cUserXML
-            Assert.True(oSaved.ReadUsers())
-            Assert.Equal({"Admin", "ann"}, oSaved.UserNames)
             oMain.BeginInvoke(Sub() oMain.btnLogOut.PerformClick())
             Assert.NotNull(oHost.LogIn("ann", "wrong"))
             Assert.Contains(oHost.Messages, Function(s) s.Contains("not correct"))

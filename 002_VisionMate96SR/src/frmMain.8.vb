@@ -384,7 +384,7 @@ Partial Public Class frmMain
             Dim oUsers As New cUserXML
 
             Dim idx As Integer
-            idx = ListView1.Items.Count - 1
+            idx = ListView1.Items.Count
             Dim firsts(idx) As String
             Dim lasts(idx) As String
             Dim usernames(idx) As String
