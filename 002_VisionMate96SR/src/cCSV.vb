@@ -292,13 +292,11 @@ Public Class cCSV
     ''' separate reads of the clock.
     ''' </summary>
     Private Function GetDate() As String
-        Dim sDate As String = Now.ToString(sDateFormat)
-        Return sDate
+        Return Now.ToString(sDateFormat)
     End Function
 
     Private Function GetTime() As String
-        Dim sTime As String = Now.ToString(sTimeFormat)
-        Return sTime
+        Return Now.ToString(sTimeFormat)
     End Function
 
     ''' <summary>

@@ -53,8 +53,7 @@ Public Class cCallback
 
     Property NumOfCodes() As Integer
         Get
-            Dim iRet As Integer = iNumOfCodes
-            Return iRet
+            Return iNumOfCodes
 
         End Get
         Set(ByVal value As Integer)
@@ -64,8 +63,7 @@ Public Class cCallback
 
     Property NumOfRows() As Integer
         Get
-            Dim iRet As Integer = iNumOfRows
-            Return iRet
+            Return iNumOfRows
 
         End Get
         Set(ByVal value As Integer)
@@ -74,8 +72,7 @@ Public Class cCallback
     End Property
     Property NumOfCols() As Integer
         Get
-            Dim iRet As Integer = iNumOfCols
-            Return iRet
+            Return iNumOfCols
 
         End Get
         Set(ByVal value As Integer)

@@ -139,8 +139,7 @@ Public Class cXL
     GetType(System.Drawing.Design.UITypeEditor))> _
     Public Property Directory() As String
         Get
-            Dim dsDir As String = sDirectory
-            Return dsDir
+            Return sDirectory
         End Get
         Set(ByVal Value As String)
             sDirectory = Value
@@ -175,8 +174,7 @@ Public Class cXL
     Category("File Format")> _
     Public Property Filename() As String
         Get
-            Dim dsName As String = sFilename
-            Return dsName
+            Return sFilename
         End Get
         Set(ByVal Value As String)
             sFilename = Value
@@ -198,8 +196,7 @@ Public Class cXL
     Category("Data Export")> _
         Public Property SendLocations() As Boolean
         Get
-            Dim dsb As Boolean = blSendLocations
-            Return dsb
+            Return blSendLocations
         End Get
         Set(ByVal Value As Boolean)
             blSendLocations = Value
@@ -213,8 +210,7 @@ Public Class cXL
     DefaultValue("yyyyMMdd")> _
         Public Property DateFormat() As String
         Get
-            Dim dsf As String = sDateFormat
-            Return dsf
+            Return sDateFormat
         End Get
         Set(ByVal Value As String)
             sDateFormat = Value
@@ -227,8 +223,7 @@ Public Class cXL
     TypeConverter(GetType(cXL))> _
         Public Property TimeFormat() As String
         Get
-            Dim dst As String = sTimeFormat
-            Return dst
+            Return sTimeFormat
         End Get
         Set(ByVal Value As String)
             sTimeFormat = Value
@@ -240,8 +235,7 @@ Public Class cXL
     Category("Data Export")> _
         Public Property AddDate() As Boolean
         Get
-            Dim dsd As Boolean = blAddDate
-            Return dsd
+            Return blAddDate
         End Get
         Set(ByVal Value As Boolean)
             blAddDate = Value
@@ -254,8 +248,7 @@ Public Class cXL
     Category("Data Export")> _
         Public Property AddTime() As Boolean
         Get
-            Dim dst As Boolean = blAddTime
-            Return dst
+            Return blAddTime
         End Get
         Set(ByVal Value As Boolean)
             blAddTime = Value
@@ -267,8 +260,7 @@ Public Class cXL
     Category("Data Export")> _
         Public Property SendRackName() As Boolean
         Get
-            Dim dSend As Boolean = blSendRackName
-            Return dSend
+            Return blSendRackName
         End Get
         Set(ByVal Value As Boolean)
             blSendRackName = Value
@@ -281,8 +273,7 @@ Public Class cXL
       TypeConverter(GetType(cXL))> _
       Public Property SpecifiedRow() As String
         Get
-            Dim dsRow As String = sSpecifiedRow
-            Return dsRow
+            Return sSpecifiedRow
         End Get
         Set(ByVal Value As String)
             sSpecifiedRow = Value
@@ -295,8 +286,7 @@ Public Class cXL
         TypeConverter(GetType(cXL))> _
         Public Property SpecifiedCol() As String
         Get
-            Dim dsCol As String = sSpecifiedCol
-            Return dsCol
+            Return sSpecifiedCol
         End Get
         Set(ByVal Value As String)
             sSpecifiedCol = Value
@@ -308,8 +298,7 @@ Public Class cXL
     Category("Data Export")> _
     Public Property SendRackNameLine() As Boolean
         Get
-            Dim dbRL As Boolean = blSendRackNameLine
-            Return dbRL
+            Return blSendRackNameLine
         End Get
         Set(ByVal Value As Boolean)
             blSendRackNameLine = Value
@@ -318,13 +307,11 @@ Public Class cXL
 
     Private Function GetDate() As String
         ' MMM and MMMM are written with the current culture's month names.
-        Dim sDate As String = Now.ToString(sDateFormat)
-        Return sDate
+        Return Now.ToString(sDateFormat)
     End Function
 
     Private Function GetTime() As String
-        Dim sTime As String = Now.ToString(sTimeFormat)
-        Return sTime
+        Return Now.ToString(sTimeFormat)
     End Function
 
     Public Sub SendRack()
