@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On 
 
 Imports Microsoft.Win32
-Imports Microsoft.Data.Odbc
+Imports System.Data.Odbc
 ''' <summary>
 ''' The class is both the settings object shown in the property grid and the TypeConverter that
 ''' supplies its drop-down lists.

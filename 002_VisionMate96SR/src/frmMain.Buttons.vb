@@ -1,14 +1,11 @@
 Option Strict Off
 Option Explicit On
 
-Imports VisionMate96_SR.Config
 Imports System.Runtime.InteropServices
 Imports System.Management
 Imports System.Reflection
-Imports MV_Common_Library.ui_type_constants
-Imports MV_Common_Library.rack_axis_constants
 Imports GemBox.Spreadsheet
-Imports Atalasoft.Dtwain
+Imports Atalasoft.Twain
 Imports VMControl
 Imports System.Drawing.Drawing2D
 

@@ -1,13 +1,10 @@
 Imports VisionMate96_SR.modGlobal
 Imports MVLinFilter
 Imports MVZoom
-Imports MVRotation
 Imports System
 Imports System.Data.Odbc
 Imports System.Management
 Imports Microsoft.Win32
-Imports VisionMate96_SR.modTypeLibs
-Imports VisionMate96_SR.modConstants
 Imports System.Drawing.Image
 Imports System.Drawing
 Imports System.Runtime.Serialization.Formatters
@@ -18,7 +15,6 @@ Imports System.Runtime.InteropServices
 Imports System.Text
 Imports System.Reflection
 Imports GemBox.Spreadsheet
-Imports VisionMate96_SR.modValue
 Imports Atalasoft.Twain
 Imports MVSmartControl
 Imports System.Xml.XPath
@@ -593,7 +589,6 @@ Partial Public Class frmMain
         Try
             Dim retTemp As String(,)
             With oCurrentRack
-                Dim alarRack(,) As String = aRack1
                 Dim x As Integer = 0
                 Dim y As Integer = 0
                 Dim ncols As Integer = .NumCols
@@ -602,7 +597,7 @@ Partial Public Class frmMain
 
                 For x = 0 To ncols - 1
                     For y = 0 To nrows - 1
-                        retTemp(x, y) = alarRack(x, nrows - 1 - y)
+                        retTemp(x, y) = aRack1(x, nrows - 1 - y)
                     Next y
                 Next x
                 ret = retTemp

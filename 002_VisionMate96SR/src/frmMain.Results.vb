@@ -12,7 +12,7 @@ Imports System.Reflection
 
 Imports GemBox.Spreadsheet
 
-Imports Atalasoft.DotTwain
+Imports Atalasoft.Twain
 
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form

@@ -4,8 +4,7 @@ Imports System.Threading
 Imports Atalasoft.Twain
 Imports System.Runtime.Remoting
 Imports VisionMate96_SR.modGlobal
-Imports VM96_Serrialise.cRack
-Imports Microsoft.Data.Odbc
+Imports System.Data.Odbc
 Imports System.Data.OleDb
 Imports GemBox.Spreadsheet
 Imports Microsoft.Win32

@@ -11,7 +11,6 @@ Imports System.Web.HttpUtility
 Imports System.Reflection
 Imports System.ComponentModel
 Imports IVMControl
-Imports IVMCameras
 Imports Atalasoft
 
 #End Region

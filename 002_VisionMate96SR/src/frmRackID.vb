@@ -1,5 +1,4 @@
 Imports System.Drawing.Drawing2D
-Imports VisionMate96_SR.Config
 
 Public Class frmRackID
 
