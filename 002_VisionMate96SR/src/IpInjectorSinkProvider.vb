@@ -28,7 +28,7 @@ Friend Class IpInjectorSinkProvider
     '/// when you want to pass information to your sink provider via
     '/// the config file.
     '/// </summary>
-    Public Sub New(ByVal properties As IDictionary, ByVal ByValproviderdata As ICollection)
+    Public Sub New(ByVal properties As IDictionary, ByVal providerData As ICollection)
     End Sub
 
     '/// <summary>

@@ -130,7 +130,7 @@ Private Sub btnZoomDiscard_Click (  ByVal sender As System.Object,   ByVal e As 
     ShowStatus ( "Cancelling Zoom, discarding results..." )
 End Sub
 
-Private Sub btnZoonStop_Click (  ByVal sender As System.Object,   ByVal e As System.EventArgs ) Handles btnZoonStop.Click
+Private Sub btnZoomStop_Click (  ByVal sender As System.Object,   ByVal e As System.EventArgs ) Handles btnZoomStop.Click
     blCancelZoom = True
 End Sub
 

@@ -186,7 +186,7 @@ Partial Class frmMain
         Me.picRemove = New System.Windows.Forms.PictureBox
         Me.picAdd = New System.Windows.Forms.PictureBox
         Me.btnZoomSkip = New System.Windows.Forms.ToolStripButton
-        Me.btnZoonStop = New System.Windows.Forms.ToolStripButton
+        Me.btnZoomStop = New System.Windows.Forms.ToolStripButton
         Me.tabResults = New System.Windows.Forms.TabPage
         Me.NotifyIcon1 = New System.Windows.Forms.NotifyIcon(Me.components)
         Me.SuspendLayout()
@@ -341,7 +341,7 @@ Partial Class frmMain
         Me.picRemove.Name = "picRemove"
         Me.picAdd.Name = "picAdd"
         Me.btnZoomSkip.Name = "btnZoomSkip"
-        Me.btnZoonStop.Name = "btnZoonStop"
+        Me.btnZoomStop.Name = "btnZoomStop"
         Me.tabResults.Name = "tabResults"
         Me.SystemToolStripMenuItem.Text = "&System"
         Me.mnuSystemScan.Text = "&Scan"
@@ -390,7 +390,7 @@ Partial Class frmMain
         Me.btnDecodeType.Text = "Decode Type"
         Me.btnFullScreenDecoding.Text = "Full Screen"
         Me.btnZoomSkip.Text = "Skip"
-        Me.btnZoonStop.Text = "Stop"
+        Me.btnZoomStop.Text = "Stop"
         Me.btnZoomDiscard.Text = "Discard"
         Me.btnLogOut.Text = "Log Out"
         Me.btnShutDown.Text = "Shutdown"
@@ -479,7 +479,7 @@ Partial Class frmMain
         Me.AutoLoginToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuAutoLoginAdmin, Me.mnuAutoLoginUser})
         Me.ToolStripMenuItem1.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuSearch, Me.ToolStripMenuItem2})
         Me.HelpToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuAbout})
-        Me.ToolStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.btnScan, Me.ToolStripSeparator1, Me.btnDecodeType, Me.btnFullScreenDecoding, Me.ToolStripSeparator2, Me.btnZoomSkip, Me.btnZoonStop, Me.btnZoomDiscard, Me.ToolStripLabel1, Me.lblRackID1, Me.btnLogOut, Me.btnShutDown})
+        Me.ToolStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.btnScan, Me.ToolStripSeparator1, Me.btnDecodeType, Me.btnFullScreenDecoding, Me.ToolStripSeparator2, Me.btnZoomSkip, Me.btnZoomStop, Me.btnZoomDiscard, Me.ToolStripLabel1, Me.lblRackID1, Me.btnLogOut, Me.btnShutDown})
         Me.StatusStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripStatusLabel1, Me.lblStatus, Me.lblDecodeTime, Me.lblDecodeType, Me.ToolStripStatusLabel2, Me.lblUser})
         Me.ToolStrip3.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripSplitButton1, Me.ToolStripSeparator5, Me.btnTableCopy, Me.btnTableCodesCopy, Me.btnTableCut, Me.btnTableSave, Me.btnTablePrint, Me.ToolStripSeparator6, Me.txtTableSearch, Me.btnTableSearch})
         Me.ToolStripSplitButton1.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.btnTableCols, Me.btnTableRows})
@@ -491,7 +491,7 @@ Partial Class frmMain
         Me.btnScan.ToolTipText = "Start Scan"
         Me.btnDecodeType.ToolTipText = "Normal Decode"
         Me.btnZoomSkip.Visible = False
-        Me.btnZoonStop.Visible = False
+        Me.btnZoomStop.Visible = False
         Me.btnZoomDiscard.Visible = False
         Me.ToolStrip3.Dock = System.Windows.Forms.DockStyle.Top
         Me.ImageListBar.ImageSize = New System.Drawing.Size(16, 16)

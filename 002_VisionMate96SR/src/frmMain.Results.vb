@@ -362,7 +362,7 @@ Partial Public Class frmMain
         Try
             btnZoomDiscard.Visible = blShowCancel
             btnZoomSkip.Visible = blShowCancel
-            btnZoonStop.Visible = blShowCancel
+            btnZoomStop.Visible = blShowCancel
             btnScan.Enabled = True
             ' DoEvents repaints the toolbar before the caller continues.
             Application.DoEvents()

@@ -36,7 +36,7 @@ Partial Public Class frmMain
 
 
 
-    Private Sub SB_StringOK(ByVal Result As String) Handles BS.StringOK
+    Private Sub BS_StringOK(ByVal Result As String) Handles BS.StringOK
         MessageBox.Show(Result)
     End Sub
 

@@ -134,7 +134,7 @@ Partial Public Class frmMain
             Dim iWid, iHt, iXStart, iYStart As Integer
             filterGraph = CType(mvSmart1.GetOcx(), MVSmartControl.IMVSCFilterGraph)
             zoomFilter = CType(filterGraph.GetFilter("MV Zoom"), MVZoom.IMVZoom)
-            If filterGraph.state = 2 Then   'Running
+            If filterGraph.State = MVSmartControl.IMVSCFGState.IMVSCFGS_RUNNING Then
 
                 zoomFilter.GetZoomArea(iXStart, iYStart, iWid, iHt)
                 If blZoomExpanding = True Then

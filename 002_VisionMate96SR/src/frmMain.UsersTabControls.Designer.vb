@@ -57,5 +57,5 @@ Partial Class frmMain
     Friend WithEvents picRemove As System.Windows.Forms.PictureBox
     Friend WithEvents picAdd As System.Windows.Forms.PictureBox
     Friend WithEvents btnZoomSkip As System.Windows.Forms.ToolStripButton
-    Friend WithEvents btnZoonStop As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnZoomStop As System.Windows.Forms.ToolStripButton
 End Class
