@@ -93,8 +93,8 @@ Public Class TCPSession
 
                     Dim size As Integer = clientSocket.Available
                     If size <> 0 Then
-                        ' New Byte(size) allocates size + 1 bytes, so the decode below drops the
-                        ' last byte and keeps exactly the size bytes that were available.
+                        ' New Byte(size) allocates size + 1 bytes; a byte that arrives after Available
+                        ' was read lands in the last one, so the decode takes every byte received.
                         Dim buffer As Byte() = New Byte(size) {}
                         Dim res As IAsyncResult = clientSocket.BeginReceive(buffer, 0, buffer.Length, SocketFlags.None, Nothing, Nothing)
 
@@ -102,7 +102,7 @@ Public Class TCPSession
                         Dim success As Boolean = res.AsyncWaitHandle.WaitOne()
                         'start an async read of the server
                         If success Then 'if we got some data lets process it
-                            sBuffered = Encoding.ASCII.GetString(buffer, 0, buffer.Length - 1)
+                            sBuffered = Encoding.ASCII.GetString(buffer, 0, clientSocket.EndReceive(res))
 
                             'Convert the byte stream into a string
                             sBuffered = sBuffered.Trim(Char.ConvertFromUtf32(0))
